@@ -5,12 +5,7 @@
 # data). Without a DISPLAY the program runs under Xvfb.
 set -eu
 cd "$(dirname "$0")"
-export DEBIAN_FRONTEND=noninteractive
-dpkg -s mono-runtime libmono-system-windows-forms4.0-cil libmono-sqlite4.0-cil xvfb xdg-utils mariadb-server fonts-droid-fallback >/dev/null 2>&1 || {
-  apt-get update -q >/dev/null
-  apt-get install -y -q mono-runtime libmono-system-windows-forms4.0-cil libmono-system-data4.0-cil \
-    libmono-sqlite4.0-cil libmono-system-runtime4.0-cil xvfb xauth xdg-utils mariadb-server fonts-droid-fallback >/dev/null
-}
+bash install.sh
 bash build.sh
 bash stubs/YunApp/mariadb.sh
 data="$HOME/.syncorders"; mkdir -p "$data"

@@ -253,7 +253,7 @@ Public Class SyncOrders
                                   " or [fjson] like '%" + Chr(34) + "app" + Chr(34) + ":" + Chr(34) + "True" + Chr(34) + "," + Chr(34) + "username" + Chr(34) + ":" + Chr(34) + "vip" + 电话SQL + Chr(34) + "," + "%' ", True, False)
 
 
-                            sql_cus = ",CustomerID=" + sql_cus
+                            If sql_cus.Length > 0 Then sql_cus = ",CustomerID=" + sql_cus
 
                         End If
                     End If

@@ -1,0 +1,12 @@
+-- Demo rows for a SyncOrders run against OrderApiStub (stand-in for the two order APIs); load after src/Database/ds_shop.sql.
+INSERT INTO [Config] ([EmployeeID], [UserID]) VALUES (1, N'管理员');
+INSERT INTO [Config] ([EmployeeID], [UserID]) VALUES (2, N'店员');
+INSERT INTO [Suppliers] ([SupplierID], [CompanyName]) VALUES (1, N'演示供应商');
+INSERT INTO [Customers] ([Phone], [fjson]) VALUES (N'13800138000', N'{"name":"张伟"}');
+INSERT INTO [Categories] ([CategoryID], [CategoryName], [CategoryName2]) VALUES (1, N'服装', N'Clothing');
+INSERT INTO [Categories] ([CategoryID], [CategoryName], [CategoryName2]) VALUES (2, N'配件', N'Accessories');
+INSERT INTO [Products] ([BarCode], [UserCode], [ProductName], [PricePurchase], [UnitPrice], [QuantityPerUnit2nd], [QuantityPerUnit], [Discount], [Tax], [UnitsOnOrder], [UnitsInStock], [Remark], [CategoryID]) VALUES (N'A1', N'U-A1', N'演示商品 A1', 5.5, 9.9, 12, 1, 0, 0, 0, 100, N'MU{Red#Blue}', 1);
+INSERT INTO [Products] ([BarCode], [UserCode], [ProductName], [PricePurchase], [UnitPrice], [QuantityPerUnit2nd], [QuantityPerUnit], [Discount], [Tax], [UnitsOnOrder], [UnitsInStock], [Remark], [CategoryID]) VALUES (N'B2', N'U-B2', N'演示商品 B2', 12, 19.9, 12, 1, 0, 0, 0, 50, NULL, 1);
+INSERT INTO [Products] ([BarCode], [UserCode], [ProductName], [PricePurchase], [UnitPrice], [QuantityPerUnit2nd], [QuantityPerUnit], [Discount], [Tax], [UnitsOnOrder], [UnitsInStock], [Remark], [CategoryID]) VALUES (N'C3', N'U-C3', N'Demo product C3', 2, 3.5, 12, 1, 0, 0, 0, 240, N'plain', 2);
+INSERT INTO [SyncOrders] ([ID], [CompanyName], [Remark], [API_URL], [API_getOrder], [API_writebackOrder], [API_writebackPackageStatus], [API_token], [usertype], [posSupplierID], [posVerifyCustomerPhone], [posUnit], [API_008]) VALUES (1, N'通途演示', N'usertype 0 packet API on OrderApiStub', N'http://127.0.0.1:18080', N'/process/resume/package/admin/getOrder', N'/process/resume/package/admin/writebackOrder', N'/process/resume/package/admin/writebackPackageStatus', N'tt-demo-token-7f3a91', 0, N'1', N'1', N'0', N'');
+INSERT INTO [SyncOrders] ([ID], [CompanyName], [Remark], [API_URL], [API_getOrder], [API_writebackOrder], [API_writebackPackageStatus], [API_token], [usertype], [posSupplierID], [posVerifyCustomerPhone], [posUnit], [API_008]) VALUES (2, N'YunApp演示', N'usertype 1 YunApp order API on OrderApiStub', N'http://127.0.0.1:18080', N'/getOrderList.do', N'', N'/updateOrderList.do', N'ya-demo-token-2c84e0', 1, N'1', N'0', N'2', N'demo');

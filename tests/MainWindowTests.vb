@@ -1,0 +1,104 @@
+''' <summary>The main window's start, settings tab and closing, against the SQL Server stand-in.</summary>
+<TestFixture>
+Public Class MainWindowTests
+
+    ''' <summary>Opens a new main window the way the program does; Load runs on Show.</summary>
+    Public Shared Function OpenMain() As Global.SyncOrders.SyncOrders
+        Dim form As New Global.SyncOrders.SyncOrders()
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
+
+    <Test>
+    Public Sub StartConnectsListsStaffAndSourcesAndArmsTheTimer()
+        Global.SyncOrders.My.MySettings.Default.DownloadOrders = 0
+        Using main = OpenMain()
+            Assert.AreEqual("本地数据连接成功。", main.TextBoxMsg.Text)
+            Assert.AreEqual(2, main.ComboBoxSyncOrderUser.Items.Count)
+            Assert.AreEqual(2, main.ListBoxImpType.Items.Count)
+            Assert.AreEqual("http://127.0.0.1:18080", main.API_URL.Text)
+            Assert.IsTrue(main.TimerRepeatDownloadOrders.Enabled)
+            Assert.AreEqual(30 * 60 * 1000, main.TimerRepeatDownloadOrders.Interval)
+            Assert.AreEqual(30D, main.NumericUpDown2.Value)
+            StringAssert.StartsWith("下次下载时间：", main.LabelAutoDownloadOrders.Text)
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub StartWithAWrongPasswordShowsAFault()
+        Global.SyncOrders.My.MySettings.Default.ConnectionString = "127.0.0.1,ds_shop,1433,v14,null,nobody"
+        Try
+            Using main = OpenMain()
+                StringAssert.EndsWith(" 出现故障 ", main.TextBoxMsg.Text)
+            End Using
+        Finally
+            Global.SyncOrders.My.MySettings.Default.ConnectionString = StandIns.ConnectionString
+        End Try
+    End Sub
+
+    <Test>
+    Public Sub RefreshReloadsStaffAndSources()
+        Using main = OpenMain()
+            StandIns.Query("INSERT INTO Config (EmployeeID, UserID) VALUES (3, N'临时')")
+            Try
+                main.TabControl1.SelectedTab = main.TabPage2
+                main.ButtonRefresh.PerformClick()
+                Assert.AreEqual(3, main.ComboBoxSyncOrderUser.Items.Count)
+            Finally
+                StandIns.Query("DELETE FROM Config WHERE EmployeeID = 3")
+            End Try
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub ChoosingASourceFillsItsOrderStatuses()
+        Using main = OpenMain()
+            main.ListBoxImpType.SelectedValue = 1
+            Assert.AreEqual(7, main.DropDownList包裹状态.Items.Count)
+            main.DropDownList包裹状态.SelectedValue = "WAIT_UPLOAD"
+            Assert.AreEqual("等待上传物流商系统", main.DropDownList包裹状态.Text)
+            main.ListBoxImpType.SelectedValue = 2
+            Assert.AreEqual(4, main.DropDownList包裹状态.Items.Count)
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub SaveKeepsUserSourceAndIntervalAndRearmsTheTimer()
+        Dim settings = Global.SyncOrders.My.MySettings.Default
+        Using main = OpenMain()
+            main.TabControl1.SelectedTab = main.TabPage2
+            main.ComboBoxSyncOrderUser.SelectedValue = 2
+            main.ListBoxImpType.SelectedValue = 2
+            main.NumericUpDown2.Value = 7
+            main.Button1.PerformClick()
+            Assert.AreEqual("2", settings.SyncOrderUser)
+            Assert.AreEqual(2, settings.SyncOrderSource)
+            Assert.AreEqual(7 * 60 * 1000, settings.DownloadOrders)
+            Assert.AreEqual("2", EmployeID)
+            Assert.AreEqual(7 * 60 * 1000, main.TimerRepeatDownloadOrders.Interval)
+        End Using
+        settings.Reload()
+        Assert.AreEqual(2, settings.SyncOrderSource)
+        Using main = OpenMain()
+            Assert.AreEqual(2, main.ListBoxImpType.SelectedValue)
+            Assert.AreEqual(2, main.ComboBoxSyncOrderUser.SelectedValue)
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub ClosingAsksForTheExitCode()
+        Dim main = OpenMain()
+        StandIns.WithModal(Of Form)(Sub() main.Close(), Sub(box) AnswerInputBox(box, "1234"))
+        Assert.IsFalse(main.IsDisposed)
+        Assert.IsTrue(main.Visible)
+        StandIns.WithModal(Of Form)(Sub() main.Close(), Sub(box) AnswerInputBox(box, "0000"))
+        Assert.IsTrue(main.IsDisposed)
+    End Sub
+
+    Private Shared Sub AnswerInputBox(box As Form, code As String)
+        box.Controls.OfType(Of TextBox).First().Text = code
+        box.AcceptButton.PerformClick()
+    End Sub
+
+End Class

@@ -1,0 +1,130 @@
+Imports Newtonsoft.Json.Linq
+
+''' <summary>检查, 导入单据, 改状态 and the download timer against the order API stand-in.</summary>
+<TestFixture>
+Public Class OrderSyncTests
+    Private main As Global.SyncOrders.SyncOrders
+
+    <SetUp>
+    Public Sub OpenWithFreshOrders()
+        File.Copy(Path.Combine(StandIns.Root, "stubs", "OrderApi", "orders.json"), StandIns.OrdersFile, True)
+        main = MainWindowTests.OpenMain()
+    End Sub
+
+    <TearDown>
+    Public Sub CloseMain()
+        main.Dispose()
+    End Sub
+
+    Private Sub Check(source As Integer, status As String)
+        main.ListBoxImpType.SelectedValue = source
+        main.DropDownList包裹状态.SelectedValue = status
+        main.ButtonCheckNew.PerformClick()
+    End Sub
+
+    Private Shared Function Stored(section As String, list As String, key As String, id As String) As JObject
+        Dim data = JObject.Parse(File.ReadAllText(StandIns.OrdersFile))
+        Return data(section)(list).First(Function(p) p(key).ToString() = id)
+    End Function
+
+    Private Shared Function OrderOf(externalId As String) As String
+        Return StandIns.Query("SELECT OrderID FROM Orders WHERE JSON_VALUE(fjson, '$.ExUKEY') = N'" & externalId & "'")
+    End Function
+
+    <Test>
+    Public Sub CheckListsThePacketsOfTheChosenStatus()
+        Check(1, "WAIT_UPLOAD")
+        Assert.AreEqual(2, main.GridView1.Rows.Count - If(main.GridView1.AllowUserToAddRows, 1, 0))
+        Dim row = tbOrderBatchTongtool.Rows(0)
+        Assert.AreEqual({"导入", "TT10001", "WAIT_UPLOAD", "2xA1,1xB2", "13800138000"}, {row(0), row(1), row(3), row(13), row(12)})
+        CollectionAssert.Contains(main.ListBoxLog.Items, "ttPacketId  :   TT10001")
+        Assert.IsTrue(main.Button生成单据.Enabled)
+    End Sub
+
+    <Test>
+    Public Sub CheckListsTheOrdersOfAYunAppSource()
+        Check(2, "待发货")
+        Assert.AreEqual(2, tbOrderBatchTongtool.Rows.Count)
+        Assert.AreEqual("2xA1{Red},12xB2", tbOrderBatchTongtool.Rows(0)(13))
+        Check(2, "")
+        Assert.AreEqual(3, tbOrderBatchTongtool.Rows.Count)
+    End Sub
+
+    <Test>
+    Public Sub CheckWithoutAValidSourceAsksForOne()
+        main.ListBoxImpType.SelectedIndex = -1
+        main.ButtonCheckNew.PerformClick()
+        Assert.AreEqual("请选择有效的同步源！", main.MessageOrder1.Text)
+    End Sub
+
+    <Test>
+    Public Sub ImportTurnsWaitUploadPacketsIntoNetOrders()
+        Check(1, "WAIT_UPLOAD")
+        main.Button生成单据.PerformClick()
+        Assert.AreEqual("完成！成功导入单据：2", main.MessageOrder1.Text)
+
+        Dim id = OrderOf("TT10001")
+        Assert.AreEqual("服务中", StandIns.Query("SELECT Status FROM Orders WHERE OrderID=" & id))
+        StringAssert.StartsWith("新网络订单[批次]", StandIns.Query("SELECT Remark FROM Orders WHERE OrderID=" & id))
+        Dim fjson = JObject.Parse(StandIns.Query("SELECT fjson FROM Orders WHERE OrderID=" & id))
+        Assert.AreEqual({"UKEY", "STEP", "ExUKEY", "ttPacketStatus", "SupplierID", "cPhone", "cName", "cAdress", "cAdress2", "cPostcode", "cCity", "cCountry", "token", "Remark", "row"},
+                        fjson.Properties().Select(Function(p) p.Name).ToArray())
+        Assert.AreEqual("WAIT_UPLOAD", fjson("ttPacketStatus").ToString())
+        Assert.AreEqual("tt-demo-token-7f3a91", fjson("token").ToString())
+        Assert.AreEqual("【散】演示商品 A1", StandIns.Query("SELECT ProductName FROM [Order Details] WHERE Quantity=2 AND OrderID=" & id))
+        Assert.AreEqual("【散】演示商品 B2", StandIns.Query("SELECT ProductName FROM [Order Details] WHERE Quantity=1 AND OrderID=" & id))
+        Assert.AreEqual(StandIns.Query("SELECT CustomerID FROM Customers WHERE Phone=N'13800138000'"), StandIns.Query("SELECT CustomerID FROM Orders WHERE OrderID=" & id))
+        Assert.AreEqual("2", StandIns.Query("SELECT count(*) FROM Sys_log_All WHERE OrderID=" & id))
+
+        ' TT10002's phone belongs to no customer: the order keeps its fjson and the default customer.
+        Assert.AreEqual("1", StandIns.Query("SELECT CustomerID FROM Orders WHERE OrderID=" & OrderOf("TT10002")))
+        Assert.AreEqual("A", Stored("usertype0", "packets", "ttPacketId", "TT10001")("ttPacketStatus").ToString())
+        Assert.AreEqual("WAIT_PICKING", Stored("usertype0", "packets", "ttPacketId", "TT10003")("ttPacketStatus").ToString())
+
+        Check(1, "WAIT_UPLOAD")
+        Assert.AreEqual(0, tbOrderBatchTongtool.Rows.Count)
+    End Sub
+
+    <Test>
+    Public Sub ImportTurnsYunAppOrdersWaitingForDeliveryIntoNetOrders()
+        Check(2, "")
+        main.Button生成单据.PerformClick()
+        Assert.AreEqual("完成！成功导入单据：2", main.MessageOrder1.Text)
+        Dim id = OrderOf("YA20261201")
+        Assert.AreEqual("{Red}演示商品 A1", StandIns.Query("SELECT ProductName FROM [Order Details] WHERE OrderID=" & id & " AND BarCode=N'A1'"))
+        Assert.AreEqual("演示商品 B2", StandIns.Query("SELECT ProductName FROM [Order Details] WHERE OrderID=" & id & " AND Quantity=12"))
+        Assert.AreEqual("待收货", Stored("usertype1", "orders", "orderId", "YA20261201")("status").ToString())
+        Assert.AreEqual("已完成", Stored("usertype1", "orders", "orderId", "YA20261130")("status").ToString())
+        Assert.AreEqual("", OrderOf("YA20261130"))
+    End Sub
+
+    <Test>
+    Public Sub ModifyStatusWritesBackWaitingForReceiptAndChecksAgain()
+        Check(2, "待发货")
+        main.GridView1.CurrentCell = main.GridView1.Rows(0).Cells(1)
+        main.ButtonModStatus.PerformClick()
+        Assert.AreEqual("待收货", Stored("usertype1", "orders", "orderId", "YA20261201")("status").ToString())
+        Assert.AreEqual(1, tbOrderBatchTongtool.Rows.Count)
+    End Sub
+
+    <Test>
+    Public Sub DownloadTimerChecksAndImportsByItself()
+        main.ListBoxImpType.SelectedValue = 1
+        main.DropDownList包裹状态.SelectedValue = "WAIT_UPLOAD"
+        GetType(Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main.TimerRepeatDownloadOrders, {EventArgs.Empty})
+        Assert.AreEqual("完成！成功导入单据：2", main.MessageOrder1.Text)
+        StringAssert.EndsWith(" 已下载订单2。", main.TextBoxMsg.Text)
+        Assert.AreEqual(StandIns.Query("SELECT count(*) FROM Orders WHERE Status=N'服务中' AND Remark LIKE N'新网络订单%'"), main.ToolStripStatusLabelNewOrder.Text)
+        Assert.IsTrue(main.TimerRepeatDownloadOrders.Enabled)
+    End Sub
+
+    <Test>
+    Public Sub WritebackPackageStatusReportsDeliveredWithFreightWeightAndCurrency()
+        Check(1, "WAIT_PICKING")
+        Assert.AreEqual("Success   ", ClassTongtu.ttwritebackPackageStatus("TT10003", 4.5, 0.25, "CNY"))
+        Dim packet = Stored("usertype0", "packets", "ttPacketId", "TT10003")
+        Assert.AreEqual({"delivered", "4.5", "250", "CNY"}, {packet("packetStatus").ToString(), packet("freight").ToString(), packet("weight").ToString(), packet("currency").ToString()})
+        StringAssert.StartsWith("Failure", ClassTongtu.ttwritebackPackageStatus("TT99999"))
+    End Sub
+
+End Class

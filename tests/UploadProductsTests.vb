@@ -1,0 +1,103 @@
+''' <summary>上传商品 (FormUploadProducts) against products that the test puts into the shop database.</summary>
+<TestFixture>
+Public Class UploadProductsTests
+    Private form As FormUploadProducts
+
+    <OneTimeSetUp>
+    Public Sub AddProducts()
+        StandIns.Query("INSERT INTO Categories (CategoryID, CategoryName, CategoryName2) VALUES (90, N'测试类', N'Test')")
+        StandIns.Query("INSERT INTO Products (BarCode, UserCode, ProductName, UnitPrice, QuantityPerUnit, QuantityPerUnit2nd, Remark, CategoryID) VALUES (N'M1', N'M1', N'变体', 2.5, 6, 12, N'MU{Red#Blue}', 90)")
+        StandIns.Query("INSERT INTO Products (BarCode, UserCode, ProductName, UnitPrice, QuantityPerUnit, QuantityPerUnit2nd, Remark, CategoryID) VALUES (N'N1', N'N1', N'单品', 1, 1, 12, NULL, 90)")
+    End Sub
+
+    <SetUp>
+    Public Sub OpenForm()
+        Global.SyncOrders.My.MySettings.Default.SyncUserID = "SHOP"
+        form = New FormUploadProducts()
+        form.Show()
+        Application.DoEvents()
+    End Sub
+
+    <TearDown>
+    Public Sub CloseForm()
+        form.Dispose()
+        Global.SyncOrders.My.MySettings.Default.AutoExp = False
+    End Sub
+
+    Private Shared Function Column(grid As DataGridView, name As String) As List(Of String)
+        Return grid.Rows.Cast(Of DataGridViewRow).Where(Function(r) Not r.IsNewRow).Select(Function(r) r.Cells(name).Value.ToString()).ToList()
+    End Function
+
+    <Test>
+    Public Sub ListsAllMuAndNonMuProductsWithTheExportColumns()
+        form.ButtonAll.PerformClick()
+        Assert.AreEqual(21, form.DataGridView1.Columns.Count)
+        Assert.AreEqual("商品标识", form.DataGridView1.Columns(0).HeaderText)
+        CollectionAssert.IsSubsetOf({"SHOP-M1", "SHOP-N1"}, Column(form.DataGridView1, "商品标识"))
+        Assert.AreEqual("Test,测试类", form.DataGridView1.Rows.Cast(Of DataGridViewRow).First(Function(r) "SHOP-M1".Equals(r.Cells(0).Value)).Cells("中文分类名称").Value)
+        form.ButtonMu.PerformClick()
+        CollectionAssert.Contains(Column(form.DataGridView1, "条形码"), "M1")
+        CollectionAssert.DoesNotContain(Column(form.DataGridView1, "条形码"), "N1")
+        Assert.AreEqual("Red#Blue", form.DataGridView1.Rows.Cast(Of DataGridViewRow).First(Function(r) "M1".Equals(r.Cells("BarCode").Value)).Cells("MU").Value)
+        form.ButtonNotMu.PerformClick()
+        CollectionAssert.Contains(Column(form.DataGridView1, "条形码"), "N1")
+        CollectionAssert.DoesNotContain(Column(form.DataGridView1, "条形码"), "M1")
+    End Sub
+
+    <Test>
+    Public Sub ClickOnAnMuProductExpandsItsVariants()
+        form.ButtonMu.PerformClick()
+        Dim row = form.DataGridView1.Rows.Cast(Of DataGridViewRow).First(Function(r) "M1".Equals(r.Cells("BarCode").Value))
+        form.DataGridView1.CurrentCell = row.Cells(0)
+        GetType(DataGridView).GetMethod("OnCellContentClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(form.DataGridView1, {New DataGridViewCellEventArgs(0, row.Index)})
+        CollectionAssert.AreEqual({"M1{Red}", "M1{Blue}", "M1"}, Column(form.DataGridView2, "条形码"))
+        CollectionAssert.AreEqual({"Red", "Blue", "-"}, Column(form.DataGridView2, "颜色"))
+    End Sub
+
+    <Test>
+    Public Sub ExpandAllAndFullAutoShowTheVariants()
+        form.ButtonMuAllExt.PerformClick()
+        Dim codes = Column(form.DataGridView2, "条形码")
+        CollectionAssert.IsSubsetOf({"M1{Red}", "M1{Blue}", "M1"}, codes)
+        CollectionAssert.DoesNotContain(codes, "N1")
+        form.ButtonAuto.PerformClick()
+        codes = Column(form.DataGridView2, "条形码")
+        Assert.Less(codes.IndexOf("N1"), codes.IndexOf("M1{Red}"))
+    End Sub
+
+    <Test>
+    Public Sub Excel2003WritesTheGridAsTabSeparatedUnicodeText()
+        form.ButtonNotMu.PerformClick()
+        Dim before = Directory.GetFiles(".", "ds_*.xls")
+        StandIns.WithModal(Of Form)(Sub() form.ButtonExcel2003.PerformClick(), Sub(box) box.Close())
+        Dim file = Directory.GetFiles(".", "ds_*.xls").Except(before).Single()
+        Dim lines = IO.File.ReadAllText(file, Text.Encoding.Unicode).Split({vbCrLf, vbLf}, StringSplitOptions.None)
+        StringAssert.StartsWith("商品标识" & vbTab & "中文分类名称" & vbTab, lines(0))
+        Assert.IsTrue(lines.Any(Function(l) l.StartsWith("'SHOP-N1" & vbTab)))
+    End Sub
+
+    <Test>
+    Public Sub Excel2007NeedsTheWindowsAceProvider()
+        form.ButtonAll.PerformClick()
+        Dim shown As String = Nothing
+        StandIns.WithModal(Of Form)(Sub() form.ButtonExcel2007.PerformClick(), Sub(box) box.Close())
+        StringAssert.StartsWith("Err0:", form.Text)
+        form.CheckBox1.Checked = True
+        Assert.IsTrue(Global.SyncOrders.My.MySettings.Default.AutoExp)
+        StandIns.WithModal(Of Form)(Sub() form.ButtonAuto.PerformClick(),
+                                    Sub(box)
+                                        shown = StandIns.MessageText(box)
+                                        box.Close()
+                                    End Sub)
+        Assert.AreEqual("有错误", shown)
+    End Sub
+
+    <Test>
+    Public Sub ShopMarkBoxKeepsSyncUserIdAndOpenFolderHandsOnTheProgramFolder()
+        form.TextBoxUserID.Text = "SHOP2"
+        Assert.AreEqual("SHOP2", Global.SyncOrders.My.MySettings.Default.SyncUserID)
+        form.ToolStrip打开目录.PerformButtonClick()
+        Global.SyncOrders.My.MyProject.Forms.SyncOrders.打开目录ToolStripMenuItem.PerformClick()
+    End Sub
+
+End Class

@@ -159,7 +159,6 @@ ORDER BY a.OrderID DESC"
             SqlDatAdpt.Fill(dt)
             DataGridViewx1.DataSource = dt
 
-            ' RowCount includes the blank new row, since AllowUserToAddRows keeps its default.
             Me.Text = "记录行数:" & DataGridViewx1.RowCount
             Cursor = System.Windows.Forms.Cursors.Arrow
 

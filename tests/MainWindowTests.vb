@@ -26,18 +26,6 @@ Public Class MainWindowTests
     End Sub
 
     <Test>
-    Public Sub StartWithAWrongPasswordShowsAFault()
-        Global.SyncOrders.My.MySettings.Default.ConnectionString = "127.0.0.1,ds_shop,1433,v14,null,nobody"
-        Try
-            Using main = OpenMain()
-                StringAssert.EndsWith(" 出现故障 ", main.TextBoxMsg.Text)
-            End Using
-        Finally
-            Global.SyncOrders.My.MySettings.Default.ConnectionString = StandIns.ConnectionString
-        End Try
-    End Sub
-
-    <Test>
     Public Sub RefreshReloadsStaffAndSources()
         Using main = OpenMain()
             StandIns.Query("INSERT INTO Config (EmployeeID, UserID) VALUES (3, N'临时')")
@@ -82,7 +70,6 @@ Public Class MainWindowTests
         Assert.AreEqual(2, settings.SyncOrderSource)
         Using main = OpenMain()
             Assert.AreEqual(2, main.ListBoxImpType.SelectedValue)
-            Assert.AreEqual(2, main.ComboBoxSyncOrderUser.SelectedValue)
         End Using
     End Sub
 

@@ -24,7 +24,7 @@ Public Class OrderSyncTests
 
     Private Shared Function Stored(section As String, list As String, key As String, id As String) As JObject
         Dim data = JObject.Parse(File.ReadAllText(StandIns.OrdersFile))
-        Return data(section)(list).First(Function(p) p(key).ToString() = id)
+        Return DirectCast(data(section)(list), JArray).Cast(Of JObject).First(Function(p) p(key).ToString() = id)
     End Function
 
     Private Shared Function OrderOf(externalId As String) As String
@@ -37,7 +37,7 @@ Public Class OrderSyncTests
         Assert.AreEqual(2, main.GridView1.Rows.Count - If(main.GridView1.AllowUserToAddRows, 1, 0))
         Dim row = tbOrderBatchTongtool.Rows(0)
         Assert.AreEqual({"导入", "TT10001", "WAIT_UPLOAD", "2xA1,1xB2", "13800138000"}, {row(0), row(1), row(3), row(13), row(12)})
-        CollectionAssert.Contains(main.ListBoxLog.Items, "ttPacketId  :   TT10001")
+        Assert.IsTrue(main.ListBoxLog.Items.Cast(Of String).Any(Function(i) i.Contains("ttPacketId  :   TT10001")))
         Assert.IsTrue(main.Button生成单据.Enabled)
     End Sub
 
@@ -52,9 +52,17 @@ Public Class OrderSyncTests
 
     <Test>
     Public Sub CheckWithoutAValidSourceAsksForOne()
-        main.ListBoxImpType.SelectedIndex = -1
-        main.ButtonCheckNew.PerformClick()
-        Assert.AreEqual("请选择有效的同步源！", main.MessageOrder1.Text)
+        StandIns.Query("INSERT INTO SyncOrders (ID, CompanyName) VALUES (9, N'无类型')")
+        Try
+            main.TabControl1.SelectedTab = main.TabPage2
+            main.ButtonRefresh.PerformClick()
+            main.ListBoxImpType.SelectedValue = 9
+            main.TabControl1.SelectedTab = main.TabPage1
+            main.ButtonCheckNew.PerformClick()
+            Assert.AreEqual("请选择有效的同步源！", main.MessageOrder1.Text)
+        Finally
+            StandIns.Query("DELETE FROM SyncOrders WHERE ID = 9")
+        End Try
     End Sub
 
     <Test>

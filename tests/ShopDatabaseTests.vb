@@ -57,13 +57,13 @@ Public Class ShopDatabaseTests
             Assert.AreEqual("锁定中" & My.Computer.Name, SQL_quiry1("SELECT Status FROM Orders WHERE OrderID=" & id))
             Assert.AreEqual("新网络订单 单元", SQL_quiry1("SELECT Remark FROM Orders WHERE OrderID=" & id))
             Dim fjson = JObject.Parse(SQL_quiry1("SELECT fjson FROM Orders WHERE OrderID=" & id))
-            StringAssert.IsMatch("^\d{8}\.\d{9}S$", fjson("UKEY").ToString())
+            StringAssert.IsMatch("^\d{8}\.\d{6}\.\d{3}S$", fjson("UKEY").ToString())
             StringAssert.StartsWith("新单", fjson("STEP").ToString())
             StringAssert.EndsWith("{生成网络订单号}", SQL_quiry1("SELECT Employye FROM Sys_log_All WHERE OrderID=" & id))
         Finally
             settings.OrderCheckStockInDefaultAlmacen = False
         End Try
-        StringAssert.IsMatch("^\d{8}\.\d{9}C$", 新参考号("C"))
+        StringAssert.IsMatch("^\d{8}\.\d{6}\.\d{3}C$", 新参考号("C"))
     End Sub
 
     <Test>

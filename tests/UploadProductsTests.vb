@@ -73,7 +73,7 @@ Public Class UploadProductsTests
         Dim file = Directory.GetFiles(".", "ds_*.xls").Except(before).Single()
         Dim lines = IO.File.ReadAllText(file, Text.Encoding.Unicode).Split({vbCrLf, vbLf}, StringSplitOptions.None)
         StringAssert.StartsWith("商品标识" & vbTab & "中文分类名称" & vbTab, lines(0))
-        Assert.IsTrue(lines.Any(Function(l) l.StartsWith("'SHOP-N1" & vbTab)))
+        Assert.IsTrue(lines.Any(Function(l) l.Contains("SHOP-N1" & vbTab & "Test,测试类" & vbTab)))
     End Sub
 
     <Test>
@@ -93,11 +93,14 @@ Public Class UploadProductsTests
     End Sub
 
     <Test>
-    Public Sub ShopMarkBoxKeepsSyncUserIdAndOpenFolderHandsOnTheProgramFolder()
+    Public Sub ShopMarkBoxKeepsSyncUserIdForTheNextWindow()
         form.TextBoxUserID.Text = "SHOP2"
         Assert.AreEqual("SHOP2", Global.SyncOrders.My.MySettings.Default.SyncUserID)
-        form.ToolStrip打开目录.PerformButtonClick()
-        Global.SyncOrders.My.MyProject.Forms.SyncOrders.打开目录ToolStripMenuItem.PerformClick()
+        Using again As New FormUploadProducts()
+            again.Show()
+            again.ButtonNotMu.PerformClick()
+            CollectionAssert.Contains(Column(again.DataGridView1, "商品标识"), "SHOP2-N1")
+        End Using
     End Sub
 
 End Class

@@ -96,7 +96,7 @@ Public Class SyncOrders
                 ClassTongtu.API_writebackPackageStatus = SQL_quiry1("SELECT API_writebackPackageStatus   FROM [SyncOrders] where ID=" & ListBoxImpType.SelectedValue, False, False)
                 ClassTongtu.API_token = SQL_quiry1("SELECT API_token   FROM [SyncOrders] where ID=" & ListBoxImpType.SelectedValue, False, False)
                 Try
-                    For Each i As String In ClassTongtu.ttCheckNew(DropDownList包裹状态.SelectedValue).ToString.Split(vbCrLf)
+                    For Each i As String In ClassTongtu.ttCheckNew(DropDownList包裹状态.SelectedValue).ToString.Split({Environment.NewLine}, StringSplitOptions.None)
                         ListBoxLog.Items.Add(i)
                     Next
                 Catch ex As Exception
@@ -109,7 +109,7 @@ Public Class SyncOrders
                 ClassYunApp.API_getOrder = SQL_quiry1("SELECT API_getOrder   FROM [SyncOrders] where ID=" & ListBoxImpType.SelectedValue, False, False)
                 ClassYunApp.API_writebackPackageStatus = SQL_quiry1("SELECT API_writebackPackageStatus   FROM [SyncOrders] where ID=" & ListBoxImpType.SelectedValue, False, False)
                 ClassYunApp.API_token = SQL_quiry1("SELECT API_token   FROM [SyncOrders] where ID=" & ListBoxImpType.SelectedValue, False, False)
-                For Each i As String In ClassYunApp.YunAppCheckNew(DropDownList包裹状态.SelectedValue).ToString.Split(vbCrLf)
+                For Each i As String In ClassYunApp.YunAppCheckNew(DropDownList包裹状态.SelectedValue).ToString.Split({Environment.NewLine}, StringSplitOptions.None)
                     ListBoxLog.Items.Add(i)
                 Next
                 GridView1.DataSource = tbOrderBatchTongtool

@@ -37,7 +37,7 @@ Public Class OrderSyncTests
         Assert.AreEqual(2, main.GridView1.Rows.Count - If(main.GridView1.AllowUserToAddRows, 1, 0))
         Dim row = tbOrderBatchTongtool.Rows(0)
         Assert.AreEqual({"导入", "TT10001", "WAIT_UPLOAD", "2xA1,1xB2", "13800138000"}, {row(0), row(1), row(3), row(13), row(12)})
-        Assert.IsTrue(main.ListBoxLog.Items.Cast(Of String).Any(Function(i) i.Contains("ttPacketId  :   TT10001")))
+        CollectionAssert.Contains(main.ListBoxLog.Items, "ttPacketId  :   TT10001")
         Assert.IsTrue(main.Button生成单据.Enabled)
     End Sub
 

@@ -1,8 +1,9 @@
 #!/usr/bin/env bash
-# Builds everything, starts MariaDB for the YunApp tests and runs the NUnit tests under Xvfb.
+# Installs and builds everything, starts MariaDB for the YunApp tests and runs the NUnit tests under Xvfb.
 # The tests start the SQL Server and order API stand-ins themselves, on fresh copies of their data.
 set -eu
 cd "$(dirname "$0")/.."
+bash install.sh
 bash build.sh
 bash stubs/YunApp/mariadb.sh
 runner=$(ls "${NUGET_PACKAGES:-$HOME/.nuget/packages}"/nunit.consolerunner/3.16.3/tools/nunit3-console.exe)

@@ -28,13 +28,13 @@ Public Class MainWindowTests
     <Test>
     Public Sub RefreshReloadsStaffAndSources()
         Using main = OpenMain()
-            StandIns.Query("INSERT INTO Config (EmployeeID, UserID) VALUES (3, N'临时')")
+            SQL_quiry1("INSERT INTO Config (EmployeeID, UserID) VALUES (3, N'临时')")
             Try
                 main.TabControl1.SelectedTab = main.TabPage2
                 main.ButtonRefresh.PerformClick()
                 Assert.AreEqual(3, main.ComboBoxSyncOrderUser.Items.Count)
             Finally
-                StandIns.Query("DELETE FROM Config WHERE EmployeeID = 3")
+                SQL_quiry1("DELETE FROM Config WHERE EmployeeID = 3")
             End Try
         End Using
     End Sub

@@ -28,7 +28,7 @@ Public Class OrderSyncTests
     End Function
 
     Private Shared Function OrderOf(externalId As String) As String
-        Return StandIns.Query("SELECT OrderID FROM Orders WHERE JSON_VALUE(fjson, '$.ExUKEY') = N'" & externalId & "'")
+        Return SQL_quiry1("SELECT OrderID FROM Orders WHERE JSON_VALUE(fjson, '$.ExUKEY') = N'" & externalId & "'")
     End Function
 
     <Test>
@@ -52,7 +52,7 @@ Public Class OrderSyncTests
 
     <Test>
     Public Sub CheckWithoutAValidSourceAsksForOne()
-        StandIns.Query("INSERT INTO SyncOrders (ID, CompanyName) VALUES (9, N'无类型')")
+        SQL_quiry1("INSERT INTO SyncOrders (ID, CompanyName) VALUES (9, N'无类型')")
         Try
             main.TabControl1.SelectedTab = main.TabPage2
             main.ButtonRefresh.PerformClick()
@@ -61,7 +61,7 @@ Public Class OrderSyncTests
             main.ButtonCheckNew.PerformClick()
             Assert.AreEqual("请选择有效的同步源！", main.MessageOrder1.Text)
         Finally
-            StandIns.Query("DELETE FROM SyncOrders WHERE ID = 9")
+            SQL_quiry1("DELETE FROM SyncOrders WHERE ID = 9")
         End Try
     End Sub
 
@@ -72,20 +72,20 @@ Public Class OrderSyncTests
         Assert.AreEqual("完成！成功导入单据：2", main.MessageOrder1.Text)
 
         Dim id = OrderOf("TT10001")
-        Assert.AreEqual("服务中", StandIns.Query("SELECT Status FROM Orders WHERE OrderID=" & id))
-        StringAssert.StartsWith("新网络订单[批次]", StandIns.Query("SELECT Remark FROM Orders WHERE OrderID=" & id))
-        Dim fjson = JObject.Parse(StandIns.Query("SELECT fjson FROM Orders WHERE OrderID=" & id))
+        Assert.AreEqual("服务中", SQL_quiry1("SELECT Status FROM Orders WHERE OrderID=" & id))
+        StringAssert.StartsWith("新网络订单[批次]", SQL_quiry1("SELECT Remark FROM Orders WHERE OrderID=" & id))
+        Dim fjson = JObject.Parse(SQL_quiry1("SELECT fjson FROM Orders WHERE OrderID=" & id))
         Assert.AreEqual({"UKEY", "STEP", "ExUKEY", "ttPacketStatus", "SupplierID", "cPhone", "cName", "cAdress", "cAdress2", "cPostcode", "cCity", "cCountry", "token", "Remark", "row"},
                         fjson.Properties().Select(Function(p) p.Name).ToArray())
         Assert.AreEqual("WAIT_UPLOAD", fjson("ttPacketStatus").ToString())
         Assert.AreEqual("tt-demo-token-7f3a91", fjson("token").ToString())
-        Assert.AreEqual("【散】演示商品 A1", StandIns.Query("SELECT ProductName FROM [Order Details] WHERE Quantity=2 AND OrderID=" & id))
-        Assert.AreEqual("【散】演示商品 B2", StandIns.Query("SELECT ProductName FROM [Order Details] WHERE Quantity=1 AND OrderID=" & id))
-        Assert.AreEqual(StandIns.Query("SELECT CustomerID FROM Customers WHERE Phone=N'13800138000'"), StandIns.Query("SELECT CustomerID FROM Orders WHERE OrderID=" & id))
-        Assert.AreEqual("2", StandIns.Query("SELECT count(*) FROM Sys_log_All WHERE OrderID=" & id))
+        Assert.AreEqual("【散】演示商品 A1", SQL_quiry1("SELECT ProductName FROM [Order Details] WHERE Quantity=2 AND OrderID=" & id))
+        Assert.AreEqual("【散】演示商品 B2", SQL_quiry1("SELECT ProductName FROM [Order Details] WHERE Quantity=1 AND OrderID=" & id))
+        Assert.AreEqual(SQL_quiry1("SELECT CustomerID FROM Customers WHERE Phone=N'13800138000'"), SQL_quiry1("SELECT CustomerID FROM Orders WHERE OrderID=" & id))
+        Assert.AreEqual("2", SQL_quiry1("SELECT count(*) FROM Sys_log_All WHERE OrderID=" & id))
 
         ' TT10002's phone belongs to no customer: the order keeps its fjson and the default customer.
-        Assert.AreEqual("1", StandIns.Query("SELECT CustomerID FROM Orders WHERE OrderID=" & OrderOf("TT10002")))
+        Assert.AreEqual("1", SQL_quiry1("SELECT CustomerID FROM Orders WHERE OrderID=" & OrderOf("TT10002")))
         Assert.AreEqual("A", Stored("usertype0", "packets", "ttPacketId", "TT10001")("ttPacketStatus").ToString())
         Assert.AreEqual("WAIT_PICKING", Stored("usertype0", "packets", "ttPacketId", "TT10003")("ttPacketStatus").ToString())
 
@@ -99,8 +99,8 @@ Public Class OrderSyncTests
         main.Button生成单据.PerformClick()
         Assert.AreEqual("完成！成功导入单据：2", main.MessageOrder1.Text)
         Dim id = OrderOf("YA20261201")
-        Assert.AreEqual("{Red}演示商品 A1", StandIns.Query("SELECT ProductName FROM [Order Details] WHERE OrderID=" & id & " AND BarCode=N'A1'"))
-        Assert.AreEqual("演示商品 B2", StandIns.Query("SELECT ProductName FROM [Order Details] WHERE OrderID=" & id & " AND Quantity=12"))
+        Assert.AreEqual("{Red}演示商品 A1", SQL_quiry1("SELECT ProductName FROM [Order Details] WHERE OrderID=" & id & " AND BarCode=N'A1'"))
+        Assert.AreEqual("演示商品 B2", SQL_quiry1("SELECT ProductName FROM [Order Details] WHERE OrderID=" & id & " AND Quantity=12"))
         Assert.AreEqual("待收货", Stored("usertype1", "orders", "orderId", "YA20261201")("status").ToString())
         Assert.AreEqual("已完成", Stored("usertype1", "orders", "orderId", "YA20261130")("status").ToString())
         Assert.AreEqual("", OrderOf("YA20261130"))
@@ -122,7 +122,7 @@ Public Class OrderSyncTests
         GetType(Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main.TimerRepeatDownloadOrders, {EventArgs.Empty})
         Assert.AreEqual("完成！成功导入单据：2", main.MessageOrder1.Text)
         StringAssert.EndsWith(" 已下载订单2。", main.TextBoxMsg.Text)
-        Assert.AreEqual(StandIns.Query("SELECT count(*) FROM Orders WHERE Status=N'服务中' AND Remark LIKE N'新网络订单%'"), main.ToolStripStatusLabelNewOrder.Text)
+        Assert.AreEqual(SQL_quiry1("SELECT count(*) FROM Orders WHERE Status=N'服务中' AND Remark LIKE N'新网络订单%'"), main.ToolStripStatusLabelNewOrder.Text)
         Assert.IsTrue(main.TimerRepeatDownloadOrders.Enabled)
     End Sub
 

@@ -5,7 +5,7 @@ Imports Newtonsoft.Json.Linq
 Public Class ShopDatabaseTests
 
     Private Shared Function NewRow(status As String, remark As String, fjson As String) As String
-        Return StandIns.Query("INSERT INTO Orders (CustomerID, EmployeeID, Status, Remark, fjson) VALUES (1, 1, N'" & status & "', N'" & remark & "', N'" & fjson & "') select scope_identity()")
+        Return SQL_quiry1("INSERT INTO Orders (CustomerID, EmployeeID, Status, Remark, fjson) VALUES (1, 1, N'" & status & "', N'" & remark & "', N'" & fjson & "') select scope_identity()")
     End Function
 
     <Test>

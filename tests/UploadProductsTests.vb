@@ -5,9 +5,9 @@ Public Class UploadProductsTests
 
     <OneTimeSetUp>
     Public Sub AddProducts()
-        StandIns.Query("INSERT INTO Categories (CategoryID, CategoryName, CategoryName2) VALUES (90, N'测试类', N'Test')")
-        StandIns.Query("INSERT INTO Products (BarCode, UserCode, ProductName, UnitPrice, QuantityPerUnit, QuantityPerUnit2nd, Remark, CategoryID) VALUES (N'M1', N'M1', N'变体', 2.5, 6, 12, N'MU{Red#Blue}', 90)")
-        StandIns.Query("INSERT INTO Products (BarCode, UserCode, ProductName, UnitPrice, QuantityPerUnit, QuantityPerUnit2nd, Remark, CategoryID) VALUES (N'N1', N'N1', N'单品', 1, 1, 12, NULL, 90)")
+        SQL_quiry1("INSERT INTO Categories (CategoryID, CategoryName, CategoryName2) VALUES (90, N'测试类', N'Test')")
+        SQL_quiry1("INSERT INTO Products (BarCode, UserCode, ProductName, UnitPrice, QuantityPerUnit, QuantityPerUnit2nd, Remark, CategoryID) VALUES (N'M1', N'M1', N'变体', 2.5, 6, 12, N'MU{Red#Blue}', 90)")
+        SQL_quiry1("INSERT INTO Products (BarCode, UserCode, ProductName, UnitPrice, QuantityPerUnit, QuantityPerUnit2nd, Remark, CategoryID) VALUES (N'N1', N'N1', N'单品', 1, 1, 12, NULL, 90)")
     End Sub
 
     <SetUp>

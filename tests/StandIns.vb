@@ -45,11 +45,6 @@ Public Class StandIns
         Next
     End Sub
 
-    ''' <summary>Runs one statement on the shop database and returns its first value as text.</summary>
-    Public Shared Function Query(sql As String) As String
-        Return SQL_quiry1(sql)
-    End Function
-
     ''' <summary>
     ''' Runs action, answering the first modal window of type T that it opens with answer (a
     ''' message box when T is Form and no other window is expected).

@@ -455,7 +455,7 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
     End Function
 
     Private Sub ToolStripSplitButton1_ButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStrip打开目录.ButtonClick
-        Process.Start(My.Forms.SyncOrders.AppPath)
+        OpenFolder(My.Forms.SyncOrders.AppPath)
     End Sub
 
     Private Sub LinkLabel1_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked

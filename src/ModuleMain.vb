@@ -629,6 +629,14 @@ Module ModuleMain
     Public Sub ShowMessage(ByVal message As String)
 
     End Sub
+    ' Mono's shell-execute does not hand a folder on to the desktop's opener, so there xdg-open is started itself.
+    Public Sub OpenFolder(ByVal folder As String)
+        If Environment.OSVersion.Platform = PlatformID.Unix Then
+            Process.Start("xdg-open", """" & folder & """")
+        Else
+            Process.Start(folder)
+        End If
+    End Sub
 
 
 End Module

@@ -83,6 +83,31 @@ Public Class MainWindowTests
         Assert.IsTrue(main.IsDisposed)
     End Sub
 
+    <Test>
+    Public Sub OpenFolderHandsTheProgramFolderToTheDesktopsOpener()
+        Dim bin As String = Path.Combine(Path.GetTempPath(), "syncorders-opener-" & Guid.NewGuid.ToString("N"))
+        Dim log As String = Path.Combine(bin, "opened.txt")
+        Directory.CreateDirectory(bin)
+        File.WriteAllText(Path.Combine(bin, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & log & """" & vbLf)
+        Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("chmod", "+x """ & Path.Combine(bin, "xdg-open") & """") With {.UseShellExecute = False}).WaitForExit()
+        Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", bin & ":" & searchPath)
+        Try
+            Using main = OpenMain(), upload As New FormUploadProducts()
+                main.打开目录ToolStripMenuItem.PerformClick()
+                upload.ToolStrip打开目录.PerformButtonClick()
+                Dim waited As Integer = 0
+                Do Until (File.Exists(log) AndAlso File.ReadAllLines(log).Length = 2) OrElse waited > 50
+                    Threading.Thread.Sleep(100)
+                    waited += 1
+                Loop
+                CollectionAssert.AreEqual({main.AppPath, main.AppPath}, File.ReadAllLines(log))
+            End Using
+        Finally
+            Environment.SetEnvironmentVariable("PATH", searchPath)
+        End Try
+    End Sub
+
     Private Shared Sub AnswerInputBox(box As Form, code As String)
         box.Controls.OfType(Of TextBox).First().Text = code
         box.AcceptButton.PerformClick()

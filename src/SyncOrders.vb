@@ -382,7 +382,8 @@ Public Class SyncOrders
                 ComboBoxSyncOrderUser.DataSource = Staff_Table
                 ComboBoxSyncOrderUser.DisplayMember = "UserID"
                 ComboBoxSyncOrderUser.ValueMember = "EmployeeID"
-                ComboBoxSyncOrderUser.SelectedValue = My.Settings.SyncOrderUser
+                ' Mono matches SelectedValue by Equals, where .NET converts the saved text to the int EmployeeID.
+                ComboBoxSyncOrderUser.SelectedValue = CInt(My.Settings.SyncOrderUser)
                 EmployeID = IIf(My.Settings.SyncOrderUser.Length = 0, 1, My.Settings.SyncOrderUser)
             Catch ex As Exception
 

@@ -66,10 +66,40 @@ Public Class MainWindowTests
             Assert.AreEqual("2", EmployeID)
             Assert.AreEqual(7 * 60 * 1000, main.TimerRepeatDownloadOrders.Interval)
         End Using
-        settings.Reload()
-        Assert.AreEqual(2, settings.SyncOrderSource)
+    End Sub
+
+    ''' <summary>
+    ''' 保存 and a restart, each run as a process of SyncOrders.Tests.exe, whose config is the
+    ''' program's own app.config: Mono's settings provider reads the config beside the entry assembly.
+    ''' </summary>
+    <Test>
+    Public Sub SavedSettingsSurviveARestart()
+        RunAgain("save")
+        Assert.AreEqual("本地数据连接成功。|" & StandIns.ConnectionString & "|2|2|7", RunAgain("start"))
+    End Sub
+
+    Private Shared Function RunAgain(job As String) As String
+        Dim p = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", """" & GetType(MainWindowTests).Assembly.Location & """ " & job) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim output As String = p.StandardOutput.ReadToEnd().Trim()
+        p.WaitForExit()
+        Return output
+    End Function
+
+    ''' <summary>The program's later runs for SavedSettingsSurviveARestart: "save" presses 保存, "start" prints what the window shows.</summary>
+    Public Shared Sub Main(args As String())
+        If args(0) = "save" Then Global.SyncOrders.My.MySettings.Default.ConnectionString = StandIns.ConnectionString
         Using main = OpenMain()
-            Assert.AreEqual(2, main.ListBoxImpType.SelectedValue)
+            main.TabControl1.SelectedTab = main.TabPage2
+            If args(0) = "save" Then
+                main.ComboBoxSyncOrderUser.SelectedValue = 2
+                main.ListBoxImpType.SelectedValue = 2
+                main.NumericUpDown2.Value = 7
+                main.Button1.PerformClick()
+            Else
+                Console.WriteLine(String.Join("|", main.TextBoxMsg.Text, Global.SyncOrders.My.MySettings.Default.ConnectionString,
+                                              main.ComboBoxSyncOrderUser.SelectedValue, main.ListBoxImpType.SelectedValue, main.NumericUpDown2.Value))
+            End If
         End Using
     End Sub
 

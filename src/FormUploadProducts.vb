@@ -93,6 +93,8 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
             strFileName = String.Format("ds_{0}.xlsx", Now.Ticks.ToString)
 
 
+            ' Mono's OleDbConnection throws from its constructor and then from its finalizer, which ends the program.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then Throw New PlatformNotSupportedException()
             Dim ConnStr As String = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" + strFileName + ";Extended Properties=""Excel 12.0 Xml;HDR=YES"""
             Dim Conn As OleDbConnection = New OleDbConnection(ConnStr)
             Conn.Open()
@@ -424,7 +426,8 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
                         If DataGridViewEXP.Columns(c).Visible = True Then
                             If DataGridViewEXP.Item(c, r).Value IsNot Nothing OrElse DataGridViewEXP.Item(c, r).Value IsNot DBNull.Value Then
                                 strvalue = DataGridViewEXP.Item(c, r).Value.ToString
-                                If DataGridViewEXP(c, r).ValueType.ToString = "System.String" Then
+                                ' Mono types a bound cell as Object; both runtimes keep the type on the column.
+                                If DataGridViewEXP.Columns(c).ValueType.ToString = "System.String" Then
 
                                     ' The leading apostrophe keeps text cells such as codes from
                                     ' being read as numbers.
@@ -455,10 +458,10 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
     End Function
 
     Private Sub ToolStripSplitButton1_ButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStrip打开目录.ButtonClick
-        OpenFolder(My.Forms.SyncOrders.AppPath)
+        OpenWithDesktop(My.Forms.SyncOrders.AppPath)
     End Sub
 
     Private Sub LinkLabel1_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabel1.LinkClicked
-        Process.Start("http://download.example/res/download/Excel2007_Pack.rar")
+        OpenWithDesktop("http://download.example/res/download/Excel2007_Pack.rar")
     End Sub
 End Class

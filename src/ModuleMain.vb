@@ -629,12 +629,12 @@ Module ModuleMain
     Public Sub ShowMessage(ByVal message As String)
 
     End Sub
-    ' Mono's shell-execute does not hand a folder on to the desktop's opener, so there xdg-open is started itself.
-    Public Sub OpenFolder(ByVal folder As String)
+    ' Mono's shell-execute does not hand a folder or URL on to the desktop's opener, so there xdg-open is started itself.
+    Public Sub OpenWithDesktop(ByVal target As String)
         If Environment.OSVersion.Platform = PlatformID.Unix Then
-            Process.Start("xdg-open", """" & folder & """")
+            Process.Start("xdg-open", """" & target & """")
         Else
-            Process.Start(folder)
+            Process.Start(target)
         End If
     End Sub
 

@@ -492,7 +492,7 @@ Public Class SyncOrders
     End Sub
 
     Private Sub 打开目录ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 打开目录ToolStripMenuItem.Click
-        OpenFolder(AppPath)
+        OpenWithDesktop(AppPath)
     End Sub
 
 

@@ -51,55 +51,32 @@ Public Class MainWindowTests
         End Using
     End Sub
 
+    ''' <summary>保存, then a restart: each a run of its own (StandIns.RunAgain) under the program's own config.</summary>
     <Test>
-    Public Sub SaveKeepsUserSourceAndIntervalAndRearmsTheTimer()
-        Dim settings = Global.SyncOrders.My.MySettings.Default
+    Public Sub SaveKeepsUserSourceAndIntervalAcrossARestartAndRearmsTheTimer()
+        Assert.AreEqual("2|" & 7 * 60 * 1000, StandIns.RunAgain(GetType(MainWindowTests), "SaveInARunOfItsOwn"))
+        Assert.AreEqual("本地数据连接成功。|" & StandIns.ConnectionString & "|2|2|7", StandIns.RunAgain(GetType(MainWindowTests), "StartInARunOfItsOwn"))
+    End Sub
+
+    ''' <summary>Presses 保存 and prints the staff that orders are then made by and the timer's interval.</summary>
+    Public Shared Sub SaveInARunOfItsOwn()
+        Global.SyncOrders.My.MySettings.Default.ConnectionString = StandIns.ConnectionString
         Using main = OpenMain()
             main.TabControl1.SelectedTab = main.TabPage2
             main.ComboBoxSyncOrderUser.SelectedValue = 2
             main.ListBoxImpType.SelectedValue = 2
             main.NumericUpDown2.Value = 7
             main.Button1.PerformClick()
-            Assert.AreEqual("2", settings.SyncOrderUser)
-            Assert.AreEqual(2, settings.SyncOrderSource)
-            Assert.AreEqual(7 * 60 * 1000, settings.DownloadOrders)
-            Assert.AreEqual("2", EmployeID)
-            Assert.AreEqual(7 * 60 * 1000, main.TimerRepeatDownloadOrders.Interval)
+            Console.WriteLine(EmployeID & "|" & main.TimerRepeatDownloadOrders.Interval)
         End Using
     End Sub
 
-    ''' <summary>
-    ''' 保存 and a restart, each run as a process of SyncOrders.Tests.exe, whose config is the
-    ''' program's own app.config: Mono's settings provider reads the config beside the entry assembly.
-    ''' </summary>
-    <Test>
-    Public Sub SavedSettingsSurviveARestart()
-        RunAgain("save")
-        Assert.AreEqual("本地数据连接成功。|" & StandIns.ConnectionString & "|2|2|7", RunAgain("start"))
-    End Sub
-
-    Private Shared Function RunAgain(job As String) As String
-        Dim p = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", """" & GetType(MainWindowTests).Assembly.Location & """ " & job) With {
-            .UseShellExecute = False, .RedirectStandardOutput = True})
-        Dim output As String = p.StandardOutput.ReadToEnd().Trim()
-        p.WaitForExit()
-        Return output
-    End Function
-
-    ''' <summary>The program's later runs for SavedSettingsSurviveARestart: "save" presses 保存, "start" prints what the window shows.</summary>
-    Public Shared Sub Main(args As String())
-        If args(0) = "save" Then Global.SyncOrders.My.MySettings.Default.ConnectionString = StandIns.ConnectionString
+    ''' <summary>Prints the message, the connection string, staff, source and interval that the window starts with.</summary>
+    Public Shared Sub StartInARunOfItsOwn()
         Using main = OpenMain()
             main.TabControl1.SelectedTab = main.TabPage2
-            If args(0) = "save" Then
-                main.ComboBoxSyncOrderUser.SelectedValue = 2
-                main.ListBoxImpType.SelectedValue = 2
-                main.NumericUpDown2.Value = 7
-                main.Button1.PerformClick()
-            Else
-                Console.WriteLine(String.Join("|", main.TextBoxMsg.Text, Global.SyncOrders.My.MySettings.Default.ConnectionString,
-                                              main.ComboBoxSyncOrderUser.SelectedValue, main.ListBoxImpType.SelectedValue, main.NumericUpDown2.Value))
-            End If
+            Console.WriteLine(String.Join("|", main.TextBoxMsg.Text, Global.SyncOrders.My.MySettings.Default.ConnectionString,
+                                          main.ComboBoxSyncOrderUser.SelectedValue, main.ListBoxImpType.SelectedValue, main.NumericUpDown2.Value))
         End Using
     End Sub
 
@@ -115,27 +92,12 @@ Public Class MainWindowTests
 
     <Test>
     Public Sub OpenFolderHandsTheProgramFolderToTheDesktopsOpener()
-        Dim bin As String = Path.Combine(Path.GetTempPath(), "syncorders-opener-" & Guid.NewGuid.ToString("N"))
-        Dim log As String = Path.Combine(bin, "opened.txt")
-        Directory.CreateDirectory(bin)
-        File.WriteAllText(Path.Combine(bin, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & log & """" & vbLf)
-        Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("chmod", "+x """ & Path.Combine(bin, "xdg-open") & """") With {.UseShellExecute = False}).WaitForExit()
-        Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
-        Environment.SetEnvironmentVariable("PATH", bin & ":" & searchPath)
-        Try
-            Using main = OpenMain(), upload As New FormUploadProducts()
-                main.打开目录ToolStripMenuItem.PerformClick()
-                upload.ToolStrip打开目录.PerformButtonClick()
-                Dim waited As Integer = 0
-                Do Until (File.Exists(log) AndAlso File.ReadAllLines(log).Length = 2) OrElse waited > 50
-                    Threading.Thread.Sleep(100)
-                    waited += 1
-                Loop
-                CollectionAssert.AreEqual({main.AppPath, main.AppPath}, File.ReadAllLines(log))
-            End Using
-        Finally
-            Environment.SetEnvironmentVariable("PATH", searchPath)
-        End Try
+        Using main = OpenMain(), upload As New FormUploadProducts()
+            CollectionAssert.AreEqual({main.AppPath, main.AppPath}, StandIns.Opened(2, Sub()
+                                                                                       main.打开目录ToolStripMenuItem.PerformClick()
+                                                                                       upload.ToolStrip打开目录.PerformButtonClick()
+                                                                                   End Sub))
+        End Using
     End Sub
 
     Private Shared Sub AnswerInputBox(box As Form, code As String)

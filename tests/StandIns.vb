@@ -71,4 +71,48 @@ Public Class StandIns
     Public Shared Function MessageText(box As Form) As String
         Return box.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(box)
     End Function
+
+    ''' <summary>
+    ''' Runs the test class's Shared Sub job in a process of its own, as the program runs: under the
+    ''' program's own app.config (SyncOrders.Tests.exe.config; Mono's settings provider reads the
+    ''' config beside the entry assembly), and outside NUnit's agent, whose legacy policy keeps an
+    ''' exception in a finalizer from ending the process. Returns what the job printed.
+    ''' </summary>
+    Public Shared Function RunAgain(testClass As Type, job As String) As String
+        Dim p = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", String.Format("""{0}"" {1} {2}", testClass.Assembly.Location, testClass.FullName, job)) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True})
+        Dim output As String = p.StandardOutput.ReadToEnd().Trim()
+        p.WaitForExit()
+        Return output
+    End Function
+
+    Public Shared Sub Main(args As String())
+        ConPublic = New SqlClient.SqlConnection(exp_sql_ConnectionString(False, ConnectionString))
+        Type.GetType(args(0)).GetMethod(args(1)).Invoke(Nothing, Nothing)
+    End Sub
+
+    ''' <summary>
+    ''' Runs action with a recording xdg-open first in PATH and returns what the desktop's opener
+    ''' was handed, once it has been called count times (or after five seconds).
+    ''' </summary>
+    Public Shared Function Opened(count As Integer, action As Action) As String()
+        Dim bin As String = Path.Combine(Path.GetTempPath(), "syncorders-opener-" & Guid.NewGuid.ToString("N"))
+        Dim log As String = Path.Combine(bin, "opened.txt")
+        Directory.CreateDirectory(bin)
+        File.WriteAllText(Path.Combine(bin, "xdg-open"), "#!/bin/sh" & vbLf & "echo ""$1"" >> """ & log & """" & vbLf)
+        Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("chmod", "+x """ & Path.Combine(bin, "xdg-open") & """") With {.UseShellExecute = False}).WaitForExit()
+        Dim searchPath As String = Environment.GetEnvironmentVariable("PATH")
+        Environment.SetEnvironmentVariable("PATH", bin & ":" & searchPath)
+        Try
+            action()
+            Dim waited As Integer = 0
+            Do Until (File.Exists(log) AndAlso File.ReadAllLines(log).Length = count) OrElse waited > 50
+                Threading.Thread.Sleep(100)
+                waited += 1
+            Loop
+            Return If(File.Exists(log), File.ReadAllLines(log), {})
+        Finally
+            Environment.SetEnvironmentVariable("PATH", searchPath)
+        End Try
+    End Function
 End Class

@@ -73,15 +73,15 @@ Public Class UploadProductsTests
         Dim file = Directory.GetFiles(".", "ds_*.xls").Except(before).Single()
         Dim lines = IO.File.ReadAllText(file, Text.Encoding.Unicode).Split({vbCrLf, vbLf}, StringSplitOptions.None)
         StringAssert.StartsWith("商品标识" & vbTab & "中文分类名称" & vbTab, lines(0))
-        Assert.IsTrue(lines.Any(Function(l) l.Contains("SHOP-N1" & vbTab & "Test,测试类" & vbTab)))
+        Dim n1 = lines.Single(Function(l) l.StartsWith("'SHOP-N1" & vbTab & "'Test,测试类" & vbTab))
+        StringAssert.Contains(vbTab & "'-" & vbTab & "1" & vbTab, n1) ' text 配置, then the number 原价
     End Sub
 
     <Test>
     Public Sub Excel2007NeedsTheWindowsAceProvider()
-        form.ButtonAll.PerformClick()
+        StringAssert.StartsWith("Err0:", StandIns.RunAgain(GetType(UploadProductsTests), "Excel2007InARunOfItsOwn"))
         Dim shown As String = Nothing
-        StandIns.WithModal(Of Form)(Sub() form.ButtonExcel2007.PerformClick(), Sub(box) box.Close())
-        StringAssert.StartsWith("Err0:", form.Text)
+        form.ButtonAll.PerformClick()
         form.CheckBox1.Checked = True
         Assert.IsTrue(Global.SyncOrders.My.MySettings.Default.AutoExp)
         StandIns.WithModal(Of Form)(Sub() form.ButtonAuto.PerformClick(),
@@ -90,6 +90,26 @@ Public Class UploadProductsTests
                                         box.Close()
                                     End Sub)
         Assert.AreEqual("有错误", shown)
+    End Sub
+
+    ''' <summary>EXCEL 2007, then the finalizers, which must not end the run; prints the title it reports.</summary>
+    Public Shared Sub Excel2007InARunOfItsOwn()
+        Using form As New FormUploadProducts()
+            form.Show()
+            form.ButtonAll.PerformClick()
+            StandIns.WithModal(Of Form)(Sub() form.ButtonExcel2007.PerformClick(), Sub(box) box.Close())
+            GC.Collect()
+            GC.WaitForPendingFinalizers()
+            Console.WriteLine(form.Text)
+        End Using
+    End Sub
+
+    <Test>
+    Public Sub PatchLinkHandsItsUrlToTheDesktopsOpener()
+        Dim click = GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        CollectionAssert.AreEqual({"http://download.example/res/download/Excel2007_Pack.rar"},
+                                  StandIns.Opened(1, Sub() click.Invoke(form.LinkLabel1, {New LinkLabelLinkClickedEventArgs(form.LinkLabel1.Links(0))})))
+        Assert.IsTrue(form.Visible)
     End Sub
 
     <Test>

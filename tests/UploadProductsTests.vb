@@ -81,7 +81,6 @@ Public Class UploadProductsTests
     Public Sub Excel2007NeedsTheWindowsAceProvider()
         StringAssert.StartsWith("Err0:", StandIns.RunAgain(GetType(UploadProductsTests), "Excel2007InARunOfItsOwn"))
         Dim shown As String = Nothing
-        form.ButtonAll.PerformClick()
         form.CheckBox1.Checked = True
         Assert.IsTrue(Global.SyncOrders.My.MySettings.Default.AutoExp)
         StandIns.WithModal(Of Form)(Sub() form.ButtonAuto.PerformClick(),

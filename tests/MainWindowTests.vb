@@ -100,7 +100,7 @@ Public Class MainWindowTests
         End Using
     End Sub
 
-    Private Shared Sub AnswerInputBox(box As Form, code As String)
+    Public Shared Sub AnswerInputBox(box As Form, code As String)
         box.Controls.OfType(Of TextBox).First().Text = code
         box.AcceptButton.PerformClick()
     End Sub

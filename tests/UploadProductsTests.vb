@@ -122,4 +122,45 @@ Public Class UploadProductsTests
         End Using
     End Sub
 
+    ''' <summary>The program's own start and end (My.Application), then a start of its own: each a run of its own (StandIns.RunAgain).</summary>
+    <Test>
+    Public Sub ShopMarkAndAutoAreSavedWhenTheProgramEnds()
+        Dim typed As String = StandIns.RunAgain(GetType(UploadProductsTests), "TypeBoxesAndEndInARunOfItsOwn")
+        StringAssert.StartsWith("SHOP-", typed)
+        Assert.AreEqual(typed & "|True", StandIns.RunAgain(GetType(UploadProductsTests), "BoxesInARunOfItsOwn"))
+    End Sub
+
+    ''' <summary>
+    ''' Starts the program, types a new 商品标识 and ticks 自动 in 上传商品 (opened from the menu), closes
+    ''' the main window with 0000 and prints the 商品标识 typed once the program has ended.
+    ''' </summary>
+    Public Shared Sub TypeBoxesAndEndInARunOfItsOwn()
+        Global.SyncOrders.My.MySettings.Default.Reset()
+        Global.SyncOrders.My.MySettings.Default.ConnectionString = StandIns.ConnectionString
+        Dim typed As String = "SHOP-" & Guid.NewGuid.ToString("N").Substring(0, 6)
+        Dim timer As New Timer() With {.Interval = 100}
+        AddHandler timer.Tick, Sub()
+                                   Dim main = Application.OpenForms.OfType(Of Global.SyncOrders.SyncOrders).FirstOrDefault()
+                                   If main Is Nothing OrElse Not main.TimerRepeatDownloadOrders.Enabled Then Return ' until Load has armed the timer
+                                   timer.Stop()
+                                   main.ToolStripMenuItem1.PerformClick()
+                                   Dim upload = Application.OpenForms.OfType(Of FormUploadProducts).Single()
+                                   upload.TextBoxUserID.Text = typed
+                                   upload.CheckBox1.Checked = True
+                                   upload.Close()
+                                   StandIns.WithModal(Of Form)(Sub() main.Close(), Sub(box) MainWindowTests.AnswerInputBox(box, "0000"))
+                               End Sub
+        timer.Start()
+        GetType(Global.SyncOrders.SyncOrders).Assembly.EntryPoint.Invoke(Nothing, {New String() {}})
+        Console.WriteLine(typed)
+    End Sub
+
+    ''' <summary>Prints what 上传商品 shows in 商品标识 and 自动 when it opens.</summary>
+    Public Shared Sub BoxesInARunOfItsOwn()
+        Using form As New FormUploadProducts()
+            form.Show()
+            Console.WriteLine(form.TextBoxUserID.Text & "|" & form.CheckBox1.Checked)
+        End Using
+    End Sub
+
 End Class

@@ -50,7 +50,7 @@ Public Class ClassTongtu
         jReqOrder.Add(New JProperty("data", jo1))
         Dim strreqOrder = JsonConvert.SerializeObject(jReqOrder)
         ' The whole request goes as JSON in the single form field q.
-        Dim result As String = WebRequestPost.postRequest(API_URL & API_getOrder, "q=" & strreqOrder, "Accept-Language:cn")
+        Dim result As String = WebRequestPost.postRequest(API_URL & API_getOrder, "q=" & Net.WebUtility.UrlEncode(strreqOrder), "Accept-Language:cn")
 
         Log("通途返回信息：" + result)
 
@@ -66,11 +66,11 @@ Public Class ClassTongtu
                 InitGVFrontendTypeSetting()
                 ' data is read as an array of groups, each holding its packets in orderArray.
                 Dim jarr As JArray = JsonConvert.DeserializeObject(jo("data").ToString)
-                If jarr IsNot Nothing And jarr.HasValues Then
+                If jarr IsNot Nothing AndAlso jarr.HasValues Then
                     For Each j In jarr
 
                         Dim jarrOrder As JArray = JsonConvert.DeserializeObject(j("orderArray").ToString)
-                        If jarrOrder IsNot Nothing And jarrOrder.HasValues Then
+                        If jarrOrder IsNot Nothing AndAlso jarrOrder.HasValues Then
 
                             For Each jo2 In jarrOrder
                                 Log("ttPacketId  :   " & jo2("ttPacketId").ToString)
@@ -96,7 +96,7 @@ Public Class ClassTongtu
 
                                 Dim pickingArray As New ttPickingArray
                                 Dim jarrSku As JArray = JsonConvert.DeserializeObject(jo2("pickingArray").ToString)
-                                If jarrSku IsNot Nothing And jarrSku.HasValues Then
+                                If jarrSku IsNot Nothing AndAlso jarrSku.HasValues Then
                                     For Each j3 In jarrSku
 
                                         pickingArray.ttPacketId = jo2("ttPacketId").ToString
@@ -115,7 +115,7 @@ Public Class ClassTongtu
                                     Log("不存在有效订单详单。")
                                 End If
                                 ' Drops the trailing comma: "2xA1,1xB2," becomes "2xA1,1xB2".
-                                If ttpacket.skuquantity.Length > 2 Then ttpacket.skuquantity = ttpacket.skuquantity.Remove(ttpacket.skuquantity.Length - 1, 1)
+                                If Len(ttpacket.skuquantity) > 2 Then ttpacket.skuquantity = ttpacket.skuquantity.Remove(ttpacket.skuquantity.Length - 1, 1)
                                 ' The row below must list its 16 values in the column order of
                                 ' InitGVFrontendTypeSetting; only WAIT_UPLOAD packets get 导入 in
                                 ' the first column.
@@ -211,7 +211,7 @@ Public Class ClassTongtu
         jo.Add(New JProperty("data", jo1))
         Dim strResultA = JsonConvert.SerializeObject(jo)
 
-        Dim resultA As String = WebRequestPost.postRequest(API_URL & API_writebackOrder, "q=" & strResultA, "Accept-Language:cn")
+        Dim resultA As String = WebRequestPost.postRequest(API_URL & API_writebackOrder, "q=" & Net.WebUtility.UrlEncode(strResultA), "Accept-Language:cn")
         Debug.Print("通途返回信息：" + resultA)
 
         ' An unparsable reply, or one without ack or errorMessage, throws, and the exception is
@@ -257,7 +257,7 @@ Public Class ClassTongtu
         jo.Add(New JProperty("data", jo1))
         Dim strResultA = JsonConvert.SerializeObject(jo)
 
-        Dim resultA As String = WebRequestPost.postRequest(API_URL & API_writebackPackageStatus, "q=" & strResultA, "Accept-Language:cn")
+        Dim resultA As String = WebRequestPost.postRequest(API_URL & API_writebackPackageStatus, "q=" & Net.WebUtility.UrlEncode(strResultA), "Accept-Language:cn")
         Debug.Print("通途返回信息：" + resultA)
 
         Try

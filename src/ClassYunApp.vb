@@ -62,14 +62,13 @@ Public Class ClassYunApp
         Dim Type As String = "1"
 
         Dim CreateTimeStart As String = "2011-11-11 14:49"
-        ' Now.ToString follows the machine's current culture, so the format of createTimeEnd
-        ' varies between machines.
-        Dim CreateTimeEnd As String = Now.ToString
+        ' createTimeEnd is written like createTimeStart, whatever the machine's culture.
+        Dim CreateTimeEnd As String = Now.ToString("yyyy-MM-dd HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
         Dim str = New StringBuilder()
-        str.AppendFormat("{0}={1}&", "token", API_token)
-        str.AppendFormat("{0}={1}&", "status", wStatus)
-        str.AppendFormat("{0}={1}&", "createTimeStart", CreateTimeStart)
-        str.AppendFormat("{0}={1}&", "createTimeEnd", CreateTimeEnd)
+        str.AppendFormat("{0}={1}&", "token", Net.WebUtility.UrlEncode(API_token))
+        str.AppendFormat("{0}={1}&", "status", Net.WebUtility.UrlEncode(wStatus))
+        str.AppendFormat("{0}={1}&", "createTimeStart", Net.WebUtility.UrlEncode(CreateTimeStart))
+        str.AppendFormat("{0}={1}&", "createTimeEnd", Net.WebUtility.UrlEncode(CreateTimeEnd))
         Dim StrPostData As String
         ' Removes only the trailing separator left by the last AppendFormat.
         StrPostData = str.ToString.TrimEnd("&"c)
@@ -84,14 +83,14 @@ Public Class ClassYunApp
             If jo IsNot Nothing And jo.HasValues Then
 
                 Dim jodata As JObject = JsonConvert.DeserializeObject(jo("data").ToString)
-                If jodata IsNot Nothing And jodata.HasValues Then
+                If jodata IsNot Nothing AndAlso jodata.HasValues Then
 
                     ' Here the table is replaced only once data has values, so a reply with an
                     ' empty data object keeps the previous table.
                     ModuleMain.tbOrderBatchTongtool = New DataTable
                     YunAppInitGVFrontendTypeSetting()
                     Dim jarr As JArray = JsonConvert.DeserializeObject(jodata("list").ToString)
-                    If jarr IsNot Nothing And jarr.HasValues Then
+                    If jarr IsNot Nothing AndAlso jarr.HasValues Then
                         For Each j In jarr
                             Log("orderId  :   " & j("orderId").ToString)
                             Log("orderDate  :   " & j("orderDate").ToString)
@@ -111,7 +110,7 @@ Public Class ClassYunApp
                             Dim jodata2 As JObject = JsonConvert.DeserializeObject(j("client").ToString)
                             ' Without a client object, the recipient fields keep whatever default
                             ' ttPacket gives them.
-                            If jodata2 IsNot Nothing And jodata2.HasValues Then
+                            If jodata2 IsNot Nothing AndAlso jodata2.HasValues Then
                                 ttpacket.recipientName = jodata2("name").ToString
                                 ttpacket.recipientAddress1 = jodata2("address").ToString
                                 ttpacket.recipientAddress2 = ""
@@ -123,7 +122,7 @@ Public Class ClassYunApp
 
                             Dim pickingArray As New ttPickingArray
                             Dim jarrSku As JArray = JsonConvert.DeserializeObject(j("details").ToString)
-                            If jarrSku IsNot Nothing And jarrSku.HasValues Then
+                            If jarrSku IsNot Nothing AndAlso jarrSku.HasValues Then
                                 For Each j3 In jarrSku
 
                                     pickingArray.quantity = j3("quantity").ToString
@@ -140,7 +139,7 @@ Public Class ClassYunApp
                                 Log("不存在有效订单详单。")
                             End If
                             ' Drops the trailing comma: "2xA1,1xB2," becomes "2xA1,1xB2".
-                            If ttpacket.skuquantity.Length > 2 Then ttpacket.skuquantity = ttpacket.skuquantity.Remove(ttpacket.skuquantity.Length - 1, 1)
+                            If Len(ttpacket.skuquantity) > 2 Then ttpacket.skuquantity = ttpacket.skuquantity.Remove(ttpacket.skuquantity.Length - 1, 1)
                             ' The last column receives payType where ClassTongtu puts platformId;
                             ' 导入 appears only when status is WAIT_UPLOAD.
                             ALttPacket.Add(ttpacket)

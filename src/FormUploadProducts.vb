@@ -424,7 +424,7 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
                 For c = 0 To DataGridViewEXP.Columns.Count - 1
                     Try
                         If DataGridViewEXP.Columns(c).Visible = True Then
-                            If DataGridViewEXP.Item(c, r).Value IsNot Nothing OrElse DataGridViewEXP.Item(c, r).Value IsNot DBNull.Value Then
+                            If DataGridViewEXP.Item(c, r).Value IsNot Nothing AndAlso DataGridViewEXP.Item(c, r).Value IsNot DBNull.Value Then
                                 strvalue = DataGridViewEXP.Item(c, r).Value.ToString
                                 ' Mono types a bound cell as Object; both runtimes keep the type on the column.
                                 If DataGridViewEXP.Columns(c).ValueType.ToString = "System.String" Then
@@ -434,6 +434,8 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
                                     strvalue = "'" & strvalue
                                 End If
                                 sw.Write(strvalue & "" & Chr(9))
+                            Else
+                                sw.Write(Chr(9))
                             End If
                         End If
                     Catch ex As Exception

@@ -91,16 +91,17 @@ Module ModuleMain
             If My.Computer.Network.IsAvailable = False Then Return "F"
             Dim addr As String = ip
             Dim wReq As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(addr), System.Net.HttpWebRequest)
-            Dim wResp As System.Net.HttpWebResponse = CType(wReq.GetResponse(), System.Net.HttpWebResponse)
-            Dim respStream As System.IO.Stream = wResp.GetResponseStream()
-            Dim respStreamReader As System.IO.StreamReader = New System.IO.StreamReader(respStream, System.Text.Encoding.[Default])
-            Dim ResponseText As String = respStreamReader.ReadToEnd()
-            respStream.Close()
-            If ResponseText.Length = 0 Then
-                System.Windows.Forms.Application.DoEvents()
-                Return "F"
-            End If
-            Return ResponseText
+            Using wResp As System.Net.HttpWebResponse = CType(wReq.GetResponse(), System.Net.HttpWebResponse)
+                Dim respStream As System.IO.Stream = wResp.GetResponseStream()
+                Dim respStreamReader As System.IO.StreamReader = New System.IO.StreamReader(respStream, System.Text.Encoding.[Default])
+                Dim ResponseText As String = respStreamReader.ReadToEnd()
+                respStream.Close()
+                If ResponseText.Length = 0 Then
+                    System.Windows.Forms.Application.DoEvents()
+                    Return "F"
+                End If
+                Return ResponseText
+            End Using
         Catch ex As Exception
             Return "WebF"
         End Try
@@ -248,7 +249,7 @@ Module ModuleMain
             Dim strSQLselectInvoiceSN As String = ""
 
             cmd.Connection = ConPublic
-            cmd.CommandTimeout = 10 * 60000
+            cmd.CommandTimeout = 10 * 60
             cmd.CommandText = "SELECT JSON_VALUE('{""EDG"":""399"",""EGG"":""28""}', '$.EDG')"
             cmd.CommandType = CommandType.Text
             Dim result As Object = ""
@@ -296,8 +297,8 @@ Module ModuleMain
                 Dim strSQLselectInvoiceSN As String = ""
 
                 cmd.Connection = cnSQL
-                ' CommandTimeout is in seconds: 10 * 60000 = 600000 s, about 6.9 days.
-                cmd.CommandTimeout = 10 * 60000
+                ' CommandTimeout is in seconds: 10 * 60 = 600 s, ten minutes.
+                cmd.CommandTimeout = 10 * 60
                 cmd.CommandText = Sql_str
                 cmd.CommandType = CommandType.Text
                 Dim result As Object = ""
@@ -315,9 +316,9 @@ Module ModuleMain
 
             Catch ex As Exception
 
-                If Sql_str.IndexOf("Vouchers") <> -1 And Sql_str <> "Alter table  Vouchers  drop   constraint   FK_Vouchers_Orders" Then
-                    SQL_quiry1("alter table Vouchers drop FK_Vouchers_Orders")
-                    SQL_quiry1(Sql_str)
+                If Sql_str.IndexOf("Vouchers") <> -1 And Sql_str <> "alter table Vouchers drop FK_Vouchers_Orders" Then
+                    ' The query is tried again only when the repair itself got through.
+                    If Not SQL_quiry1("alter table Vouchers drop FK_Vouchers_Orders").StartsWith("错误") Then SQL_quiry1(Sql_str)
                 End If
                 Return "错误" & ex.Message
             Finally
@@ -519,7 +520,7 @@ Module ModuleMain
 
             Dim cmd As New SqlCommand
             cmd.Connection = ConPublic
-            cmd.CommandTimeout = 10 * 60000
+            cmd.CommandTimeout = 10 * 60
 
             Try
                 cmd.CommandText = "if NOT exists(select * from sysobjects where name= N'Sys_log_All') CREATE TABLE [Sys_log_All]([ID] [int] IDENTITY(1,1) NOT NULL,[OrderID] [int] NULL,[OrderDate] [datetime] NULL,[Employye] [ntext] NULL,[SubTotal] [money] NULL) ON [PRIMARY] TEXTIMAGE_ON [PRIMARY]"
@@ -599,8 +600,8 @@ Module ModuleMain
         Dim add_UserDefined As String = ""
 
         ' "8412345{red}" looks up "8412345" and prefixes the product name with "{red}". A value
-        ' ending in "}" with no "{" makes Substring throw out of this function.
-        If SQL_BarCode.EndsWith("}") Then
+        ' ending in "}" with no "{" is looked up as it is.
+        If SQL_BarCode.EndsWith("}") AndAlso SQL_BarCode.IndexOf("{") >= 0 Then
             Dim barcyt As String = SQL_BarCode
             SQL_BarCode = barcyt.Substring(0, SQL_BarCode.IndexOf("{"))
             add_UserDefined = "N'" & barcyt.Replace(SQL_BarCode, "").Replace("'", "''") & "' + "

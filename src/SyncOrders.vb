@@ -89,7 +89,7 @@ Public Class SyncOrders
 
         Select Case usertype
 
-            Case 0
+            Case "0"
                 ClassTongtu.API_URL = SQL_quiry1("SELECT API_URL  FROM [SyncOrders] where ID=" & ListBoxImpType.SelectedValue, False, False)
                 ClassTongtu.API_getOrder = SQL_quiry1("SELECT API_getOrder   FROM [SyncOrders] where ID=" & ListBoxImpType.SelectedValue, False, False)
                 ClassTongtu.API_writebackOrder = SQL_quiry1("SELECT API_writebackOrder   FROM [SyncOrders] where ID=" & ListBoxImpType.SelectedValue, False, False)
@@ -104,7 +104,7 @@ Public Class SyncOrders
                 End Try
                 GridView1.DataSource = tbOrderBatchTongtool
 
-            Case 1
+            Case "1"
                 ClassYunApp.API_URL = SQL_quiry1("SELECT API_URL  FROM [SyncOrders] where ID=" & ListBoxImpType.SelectedValue, False, False)
                 ClassYunApp.API_getOrder = SQL_quiry1("SELECT API_getOrder   FROM [SyncOrders] where ID=" & ListBoxImpType.SelectedValue, False, False)
                 ClassYunApp.API_writebackPackageStatus = SQL_quiry1("SELECT API_writebackPackageStatus   FROM [SyncOrders] where ID=" & ListBoxImpType.SelectedValue, False, False)
@@ -150,10 +150,10 @@ Public Class SyncOrders
 
             Select Case usertype
 
-                Case 0   '自己接口，
+                Case "0"   '自己接口，
                     ptS = "WAIT_UPLOAD"
 
-                Case 1  '服务器接口
+                Case "1"  '服务器接口
                     ptS = "待发货"
 
             End Select
@@ -229,10 +229,10 @@ Public Class SyncOrders
                     o.Add(New Newtonsoft.Json.Linq.JProperty("cCountry", row(11).ToString)) '国家
                     Select Case usertype
 
-                        Case 0
+                        Case "0"
                             o.Add(New Newtonsoft.Json.Linq.JProperty("token", ClassTongtu.API_token))
 
-                        Case 1
+                        Case "1"
                             o.Add(New Newtonsoft.Json.Linq.JProperty("token", ClassYunApp.API_token))
 
                     End Select
@@ -280,9 +280,9 @@ Public Class SyncOrders
                     Log("生成一张单据:")
                     Select Case usertype
 
-                        Case 0
+                        Case "0"
                             Log(ClassTongtu.ttWritebackOrder(收货人客户名称.ToString, "A", Nothing, Nothing, UUkey, Nothing))
-                        Case 1
+                        Case "1"
                             Log(ClassYunApp.YunAppWritebackOrder(收货人客户名称.ToString, "待收货", Nothing, Nothing, Nothing, Nothing))
 
                     End Select
@@ -290,9 +290,9 @@ Public Class SyncOrders
                     Log("生成一张单据-Debug ")
                     Select Case usertype
 
-                        Case 0
+                        Case "0"
 
-                        Case 1
+                        Case "1"
                             Log("生成一张单据      Debug " + ClassYunApp.YunAppWritebackOrder(收货人客户名称.ToString, "待发货", Nothing, Nothing, Nothing, Nothing))
 
                     End Select
@@ -451,13 +451,15 @@ Public Class SyncOrders
 
 
         TimerRepeatDownloadOrders.Enabled = False
-        CheckNew()
-        Process()
+        Try
+            CheckNew()
+            Process()
 
-        TextBoxMsg.Text = Now & " 已下载订单" & sucess & "。"
-        ToolStripStatusLabelNewOrder.Text = ModuleMain.SQL_quiry1("SELECT  count(*)  FROM  Orders  WHERE    [Status]=N'服务中'  and convert(nvarchar(255),Remark) like '新网络订单%'", True, False)
-
-        TimerRepeatDownloadOrders.Enabled = True
+            TextBoxMsg.Text = Now & " 已下载订单" & sucess & "。"
+            ToolStripStatusLabelNewOrder.Text = ModuleMain.SQL_quiry1("SELECT  count(*)  FROM  Orders  WHERE    [Status]=N'服务中'  and convert(nvarchar(255),Remark) like '新网络订单%'", True, False)
+        Finally
+            TimerRepeatDownloadOrders.Enabled = True
+        End Try
 
 
     End Sub
@@ -546,20 +548,21 @@ Public Class SyncOrders
 
             Dim qstr As String = String.Format("select count(*) From `user` where `username` = '{0}'", MySqlHelper.EscapeString(If(username, "")))
 
-            If exMysql(qstr, connectionString) <> "0" Then
+            If Val(exMysql(qstr, connectionString)) <> 0 Then
                 MsgBox("用户名已存在！")
                 Return False
             End If
 
 
-            Dim myConnection As New MySqlConnection(connectionString)
+            Using myConnection As New MySqlConnection(connectionString)
 
-            myConnection.Open()
-            Dim myCommand As New MySqlCommand(str, myConnection)
+                myConnection.Open()
+                Dim myCommand As New MySqlCommand(str, myConnection)
 
-            Dim o As Object = myCommand.ExecuteScalar()
-            If o IsNot Nothing Then o = o.ToString Else o = ""
-            myConnection.Close()
+                Dim o As Object = myCommand.ExecuteScalar()
+                If o IsNot Nothing Then o = o.ToString Else o = ""
+                myConnection.Close()
+            End Using
 
         Catch ex As MySqlException
             Select Case ex.Number
@@ -590,16 +593,17 @@ Public Class SyncOrders
     End Sub
     Public Function exMysql(ByVal queryString As String, Optional ByVal connectionString As String = "server=shop.example;uid=sa;pwd=PRESTASHOP_DB_PASSWORD;database=pres") As String
         Try
-            Dim myConnection As New MySqlConnection(connectionString)
-            myConnection.Open()
+            Using myConnection As New MySqlConnection(connectionString)
+                myConnection.Open()
 
-            Dim myCommand As New MySqlCommand(queryString, myConnection)
+                Dim myCommand As New MySqlCommand(queryString, myConnection)
 
-            Dim o As Object = myCommand.ExecuteScalar()
-            If o IsNot Nothing Then o = o.ToString Else o = ""
-            myConnection.Close()
+                Dim o As Object = myCommand.ExecuteScalar()
+                If o IsNot Nothing Then o = o.ToString Else o = ""
+                myConnection.Close()
 
-            Return CStr(o)
+                Return CStr(o)
+            End Using
         Catch
             Return ""
         End Try

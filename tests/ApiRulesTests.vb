@@ -55,6 +55,19 @@ Public Class ApiRulesTests
     End Sub
 
     <Test>
+    Public Sub APacketWithoutPickingArrayOrAnOrderWithoutClientKeepsTheOthers()
+        Dim data = Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(Path.Combine(StandIns.Root, "stubs", "OrderApi", "orders.json")))
+        Dim packets = data("usertype0")("packets")
+        packets(0)("pickingArray") = Newtonsoft.Json.Linq.JValue.CreateNull()
+        TongtuLog("{""data"":[{""orderArray"":" & packets.ToString() & "}]}")
+        Assert.AreEqual(packets.Count(), tbOrderBatchTongtool.Rows.Count)
+        Dim orders = data("usertype1")("orders")
+        orders(0)("client") = Newtonsoft.Json.Linq.JValue.CreateNull()
+        YunAppLog("{""data"":{""list"":" & orders.ToString() & "}}")
+        Assert.AreEqual(orders.Count(), tbOrderBatchTongtool.Rows.Count)
+    End Sub
+
+    <Test>
     Public Sub WritebackOrderSendsOnlyTheOptionalFieldsGiven()
         api.Reply = "{""ack"":""Success"",""errorMessage"":""""}"
         Assert.AreEqual("Success   ", ClassTongtu.ttWritebackOrder("TT1", "U", Nothing, "no stock"))

@@ -29,7 +29,7 @@ Public Class CannedApi
 
     ''' <summary>The JSON that a usertype-0 call sent in its form field q.</summary>
     Public Function SentData() As Newtonsoft.Json.Linq.JObject
-        Return Newtonsoft.Json.Linq.JObject.Parse(LastBody.Substring(2))("data")
+        Return Newtonsoft.Json.Linq.JObject.Parse(Net.WebUtility.UrlDecode(LastBody.Substring(2)))("data")
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

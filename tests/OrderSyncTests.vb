@@ -119,11 +119,22 @@ Public Class OrderSyncTests
     Public Sub DownloadTimerChecksAndImportsByItself()
         main.ListBoxImpType.SelectedValue = 1
         main.DropDownList包裹状态.SelectedValue = "WAIT_UPLOAD"
-        GetType(Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main.TimerRepeatDownloadOrders, {EventArgs.Empty})
+        Dim tick As Action = Sub() GetType(Timer).GetMethod("OnTick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main.TimerRepeatDownloadOrders, {EventArgs.Empty})
+        tick()
         Assert.AreEqual("完成！成功导入单据：2", main.MessageOrder1.Text)
         StringAssert.EndsWith(" 已下载订单2。", main.TextBoxMsg.Text)
         Assert.AreEqual(SQL_quiry1("SELECT count(*) FROM Orders WHERE Status=N'服务中' AND Remark LIKE N'新网络订单%'"), main.ToolStripStatusLabelNewOrder.Text)
         Assert.IsTrue(main.TimerRepeatDownloadOrders.Enabled)
+
+        ' An order API that can't be reached fails the tick, and the timer stays armed.
+        SQL_quiry1("UPDATE SyncOrders SET API_URL = N'http://127.0.0.1:9' WHERE ID = 2")
+        Try
+            main.ListBoxImpType.SelectedValue = 2
+            Assert.Throws(Of Reflection.TargetInvocationException)(Sub() tick())
+            Assert.IsTrue(main.TimerRepeatDownloadOrders.Enabled)
+        Finally
+            SQL_quiry1("UPDATE SyncOrders SET API_URL = N'http://127.0.0.1:18080' WHERE ID = 2")
+        End Try
     End Sub
 
     <Test>

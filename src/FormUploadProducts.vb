@@ -179,7 +179,7 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
 
     End Function
 
-    Private Sub FormDbviewer_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormUploadProducts_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     End Sub
     '执行SQL语句,显示表数据
     Private Sub sql_tb(ByVal sqlstr As String, ByVal DataGridViewx1 As DataGridView)
@@ -221,7 +221,7 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
         End Try
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonAll.Click
+    Private Sub ButtonAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonAll.Click
         Call refresh1()
     End Sub
     Private Sub refresh1()
@@ -277,12 +277,12 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
     End Function
 
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonExcel2007.Click
+    Private Sub ButtonExcel2007_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonExcel2007.Click
         Me.Text = toexcel(LeafData0000)
         MsgBox(My.Forms.SyncOrders.AppPath)
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonMuAllExt.Click
+    Private Sub ButtonMuAllExt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonMuAllExt.Click
         ' Merging into this fresh, column-less table adopts the first result's columns.
         LeafData0000 = New DataTable
 
@@ -340,11 +340,11 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
         LeafData0000.Merge(dt)
     End Sub
 
-    Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonMu.Click
+    Private Sub ButtonMu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonMu.Click
         sql_tb(SQLMU, DataGridView1)
     End Sub
 
-    Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonAuto.Click
+    Private Sub ButtonAuto_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonAuto.Click
         ' Non-MU rows come first, then the expansions. Both use SQL_org's columns, so the merged
         ' rows line up.
         LeafData0000 = New DataTable
@@ -379,7 +379,7 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
 
     End Sub
 
-    Private Sub Button4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonNotMu.Click
+    Private Sub ButtonNotMu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonNotMu.Click
         sql_tb(SQLNOTMU, DataGridView1)
     End Sub
 
@@ -459,7 +459,7 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
 
     End Function
 
-    Private Sub ToolStripSplitButton1_ButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStrip打开目录.ButtonClick
+    Private Sub ToolStrip打开目录_ButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolStrip打开目录.ButtonClick
         OpenWithDesktop(My.Forms.SyncOrders.AppPath)
     End Sub
 

@@ -18,7 +18,7 @@ Public Class SyncOrders
 
     Public AppPath As String = Application.StartupPath
 
-    Private Sub FormSyncTongtu_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub SyncOrders_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             Dim DBstr As String = exp_sql_ConnectionString(False, My.Settings.ConnectionString, "")
             If DBstr <> "ERROR" Then
@@ -67,7 +67,7 @@ Public Class SyncOrders
 
 
     End Sub
-    Private Sub ButtonImpJSONTest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonCheckNew.Click
+    Private Sub ButtonCheckNew_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonCheckNew.Click
         CheckNew()
     End Sub
     Private Sub CheckNew()
@@ -352,7 +352,7 @@ Public Class SyncOrders
         End Try
     End Sub
 
-    Private Sub ComboBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBoxSyncOrderUser.SelectedIndexChanged
+    Private Sub ComboBoxSyncOrderUser_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBoxSyncOrderUser.SelectedIndexChanged
     End Sub
 
     Private Sub ButtonRefresh_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonRefresh.Click
@@ -444,7 +444,7 @@ Public Class SyncOrders
         Me.Close()
     End Sub
 
-    Private Sub TimerRepeat_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimerRepeatDownloadOrders.Tick
+    Private Sub TimerRepeatDownloadOrders_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TimerRepeatDownloadOrders.Tick
         If My.Settings.ConnectionString.Length = 0 Then Return
 
         TextBoxMsg.Text = Now & " 开始下载订单"

@@ -14,7 +14,7 @@ Public Class ClassTongtu
     Public Shared API_writebackOrder As String = "/process/resume/package/admin/writebackOrder"
     Public Shared API_writebackPackageStatus As String = "/process/resume/package/admin/writebackPackageStatus"
 
-    Public Shared ListBoxLog As New StringBuilder
+    Public Shared LogBuffer As New StringBuilder
     Public Shared ALttPacket As New ArrayList
     Public Shared ALttPickingArray As New ArrayList
 
@@ -23,7 +23,7 @@ Public Class ClassTongtu
     ''' 记录Log
     ''' </summary>
     Public Shared Sub Log(ByVal i As String)
-        ListBoxLog.AppendLine(i)
+        LogBuffer.AppendLine(i)
     End Sub
 
     ''' <summary>
@@ -63,7 +63,7 @@ Public Class ClassTongtu
                 ' an empty data array leaves an empty table, while an empty reply keeps the
                 ' previous table.
                 ModuleMain.tbOrderBatchTongtool = New DataTable
-                InitGVFrontendTypeSetting()
+                InitOrderBatchColumns()
                 ' data is read as an array of groups, each holding its packets in orderArray.
                 Dim jarr As JArray = JsonConvert.DeserializeObject(jo("data").ToString)
                 If jarr IsNot Nothing AndAlso jarr.HasValues Then
@@ -117,7 +117,7 @@ Public Class ClassTongtu
                                 ' Drops the trailing comma: "2xA1,1xB2," becomes "2xA1,1xB2".
                                 If Len(ttpacket.skuquantity) > 2 Then ttpacket.skuquantity = ttpacket.skuquantity.Remove(ttpacket.skuquantity.Length - 1, 1)
                                 ' The row below must list its 16 values in the column order of
-                                ' InitGVFrontendTypeSetting; only WAIT_UPLOAD packets get 导入 in
+                                ' InitOrderBatchColumns; only WAIT_UPLOAD packets get 导入 in
                                 ' the first column.
                                 ALttPacket.Add(ttpacket)
 
@@ -148,13 +148,13 @@ Public Class ClassTongtu
 
         ' The same builder is returned on every call and this class never clears it, so it holds
         ' every line logged so far.
-        Return ListBoxLog
+        Return LogBuffer
     End Function
 
     ''' <summary>
     ''' 初始化Datatable结构
     ''' </summary>
-    Public Shared Sub InitGVFrontendTypeSetting()
+    Public Shared Sub InitOrderBatchColumns()
         ' Columns are added only to a table without any; ttCheckNew always passes a new table, so
         ' they are built there each time.
         If ModuleMain.tbOrderBatchTongtool.Columns.Count = 0 Then
@@ -183,7 +183,7 @@ Public Class ClassTongtu
                                             Optional ByVal trackingNumber As String = Nothing, Optional ByVal failureReason As String = Nothing, _
                                             Optional ByVal logisticsSysId As String = Nothing, Optional ByVal uploadCarrier As String = Nothing)
 
-        ' Debug.Print writes only in debug builds and does not reach ListBoxLog.
+        ' Debug.Print writes only in debug builds and does not reach LogBuffer.
         Debug.Print("回写 [A 已在物流公司系统下单]到通途")
 
         ' Optional fields left Nothing are omitted from the JSON, unlike ttCheckNew, which sends

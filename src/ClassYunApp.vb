@@ -18,9 +18,9 @@ Public Class ClassYunApp
     Public Shared API_writebackPackageStatus As String = "/updateOrderList.do"
 
     ''' <summary>
-    ''' This log buffer is separate from ClassTongtu.ListBoxLog, and this class never clears it.
+    ''' This log buffer is separate from ClassTongtu.LogBuffer, and this class never clears it.
     ''' </summary>
-    Public Shared ListBoxLog As New StringBuilder
+    Public Shared LogBuffer As New StringBuilder
     Public Shared ALttPacket As New ArrayList
     Public Shared ALttPickingArray As New ArrayList
 
@@ -28,7 +28,7 @@ Public Class ClassYunApp
     ''' <summary>
     ''' 初始化Datatable结构
     ''' </summary>
-    Public Shared Sub YunAppInitGVFrontendTypeSetting()
+    Public Shared Sub YunAppInitOrderBatchColumns()
         ' The labels differ from ClassTongtu, but the count and order of the 16 columns match, so
         ' both fill rows the same way.
         If ModuleMain.tbOrderBatchTongtool.Columns.Count = 0 Then
@@ -47,7 +47,7 @@ Public Class ClassYunApp
     ''' 记录Log
     ''' </summary>
     Public Shared Sub Log(ByVal i As String)
-        ListBoxLog.AppendLine(i)
+        LogBuffer.AppendLine(i)
     End Sub
 
 
@@ -88,7 +88,7 @@ Public Class ClassYunApp
                     ' Here the table is replaced only once data has values, so a reply with an
                     ' empty data object keeps the previous table.
                     ModuleMain.tbOrderBatchTongtool = New DataTable
-                    YunAppInitGVFrontendTypeSetting()
+                    YunAppInitOrderBatchColumns()
                     Dim jarr As JArray = JsonConvert.DeserializeObject(jodata("list").ToString)
                     If jarr IsNot Nothing AndAlso jarr.HasValues Then
                         For Each j In jarr
@@ -168,7 +168,7 @@ Public Class ClassYunApp
             Log(" ERR: " & ex.Message)
         End Try
 
-        Return ListBoxLog
+        Return LogBuffer
     End Function
 
 

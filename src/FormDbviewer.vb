@@ -56,19 +56,19 @@ ORDER BY a.OrderID DESC"
                         ' On a new workbook the sheet does not exist, so the DELETE throws and the
                         ' Catch creates the sheet. If CREATE also fails, the outer Catch returns
                         ' "Err:".
-                        Dim AGTcmd As New OleDb.OleDbCommand(colfilter, AdoCon)
+                        Dim cmd As New OleDb.OleDbCommand(colfilter, AdoCon)
                         Try
 
                             Dim sqlinsert As String = "DELETE FROM [Sheet1$];"
-                            AGTcmd.CommandText = sqlinsert
-                            AGTcmd.ExecuteNonQuery()
+                            cmd.CommandText = sqlinsert
+                            cmd.ExecuteNonQuery()
 
                         Catch ex As Exception
 
 
                             colfilter = "CREATE TABLE [Sheet1] (" + colfilter + ")"
-                            AGTcmd.CommandText = colfilter
-                            AGTcmd.ExecuteNonQuery()
+                            cmd.CommandText = colfilter
+                            cmd.ExecuteNonQuery()
 
                         End Try
 
@@ -81,7 +81,7 @@ ORDER BY a.OrderID DESC"
                                 colfilter = ""
 
                                 datarow = dr.ItemArray
-                                AGTcmd.Parameters.Clear()
+                                cmd.Parameters.Clear()
 
                                 i = 0
                                 While i < dt.Columns.Count
@@ -90,7 +90,7 @@ ORDER BY a.OrderID DESC"
                                     colfilter = colfilter + "?,"
                                     ' OLE DB binds "?" markers by position, not by name, so
                                     ' parameters must be added in column order.
-                                    AGTcmd.Parameters.AddWithValue("@p" & i, datarow(i).ToString())
+                                    cmd.Parameters.AddWithValue("@p" & i, datarow(i).ToString())
 
                                     i += 1
                                 End While
@@ -99,8 +99,8 @@ ORDER BY a.OrderID DESC"
 
                                 Else
                                     colfilter = colfilter.TrimEnd(",")
-                                    AGTcmd.CommandText = "INSERT INTO [Sheet1] (" + colfield + ") VALUES ( " + colfilter + ")"
-                                    AGTcmd.ExecuteNonQuery()
+                                    cmd.CommandText = "INSERT INTO [Sheet1] (" + colfield + ") VALUES ( " + colfilter + ")"
+                                    cmd.ExecuteNonQuery()
                                 End If
 
 

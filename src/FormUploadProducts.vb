@@ -74,7 +74,7 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
     ''' Holds the table last loaded by sql_tb or built by the expand buttons. The Excel 2007 export
     ''' writes this table, whichever grid shows it.
     ''' </summary>
-    Private LeafData0000 As DataTable
+    Private ExportData As DataTable
 
 
     ''' <summary>
@@ -183,7 +183,7 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
     End Sub
     '执行SQL语句,显示表数据
     Private Sub sql_tb(ByVal sqlstr As String, ByVal DataGridViewx1 As DataGridView)
-        ' Errors are appended to the status label. LeafData0000 then keeps its previous table even
+        ' Errors are appended to the status label. ExportData then keeps its previous table even
         ' though the grid has already been cleared.
         Try
             Me.Text = "读取中..."
@@ -214,7 +214,7 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
             Me.Text = "记录行数:" & DataGridViewx1.RowCount
             Me.Cursor = Cursors.Arrow
 
-            LeafData0000 = dt
+            ExportData = dt
 
         Catch ex As Exception
             TextBoxMsg.Text &= vbCrLf & vbCrLf & ex.Message
@@ -278,17 +278,17 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
 
 
     Private Sub ButtonExcel2007_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonExcel2007.Click
-        Me.Text = toexcel(LeafData0000)
+        Me.Text = toexcel(ExportData)
         MsgBox(My.Forms.SyncOrders.AppPath)
     End Sub
 
     Private Sub ButtonMuAllExt_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonMuAllExt.Click
         ' Merging into this fresh, column-less table adopts the first result's columns.
-        LeafData0000 = New DataTable
+        ExportData = New DataTable
 
         展开MU()
 
-        DataGridView2.DataSource = LeafData0000
+        DataGridView2.DataSource = ExportData
 
         Me.Text = "记录行数:" & DataGridView2.RowCount
         Me.Cursor = Cursors.Arrow
@@ -337,7 +337,7 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
         dt = New DataTable
         da.Fill(dt)
         ' Filled tables carry no primary key, so Merge appends rows rather than matching them.
-        LeafData0000.Merge(dt)
+        ExportData.Merge(dt)
     End Sub
 
     Private Sub ButtonMu_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonMu.Click
@@ -347,19 +347,19 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
     Private Sub ButtonAuto_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonAuto.Click
         ' Non-MU rows come first, then the expansions. Both use SQL_org's columns, so the merged
         ' rows line up.
-        LeafData0000 = New DataTable
+        ExportData = New DataTable
 
         合并数据(SQLNOTMU)
         展开MU()
 
-        DataGridView2.DataSource = LeafData0000
+        DataGridView2.DataSource = ExportData
 
         Me.Text = "记录行数:" & DataGridView2.RowCount
 
 
         If My.Settings.AutoExp = True Then
 
-            Dim strFilename As String = toexcel(LeafData0000)
+            Dim strFilename As String = toexcel(ExportData)
             Me.Text = strFilename
 
             ' toexcel writes relative to the current directory, so this check assumes that

@@ -20,13 +20,13 @@ Public Class ApiRulesTests
 
     Private Function TongtuLog(reply As String) As String
         api.Reply = reply
-        ClassTongtu.ListBoxLog.Clear()
+        ClassTongtu.LogBuffer.Clear()
         Return ClassTongtu.ttCheckNew("").ToString()
     End Function
 
     Private Function YunAppLog(reply As String) As String
         api.Reply = reply
-        ClassYunApp.ListBoxLog.Clear()
+        ClassYunApp.LogBuffer.Clear()
         Return ClassYunApp.YunAppCheckNew("").ToString()
     End Function
 

@@ -162,7 +162,7 @@ Public Class ClassTongtu
             Dim strArray As String() = {"操作", "通途内部号", "跟踪号", "包裹状态", "最后更新时间", "物流商系统单号", "收件人姓名", "收件人街道", "收件人街道2", "收件人城市", "收件人邮编", "收件人国家", "收件人电话", "货号x数量", "通途订单号", "平台类型"}
             For i As Integer = 0 To strArray.Length - 1
                 Dim column As DataColumn = New DataColumn()
-                column.DataType = System.Type.GetType("System.String")
+                column.DataType = GetType(String)
                 column.ColumnName = strArray(i)
                 ModuleMain.tbOrderBatchTongtool.Columns.Add(column)
             Next

@@ -35,7 +35,7 @@ Public Class ClassYunApp
             Dim strArray As String() = {"操作", "内部号", "跟踪号", "包裹状态", "最后更新时间", "物流商系统单号", "收件人姓名", "收件人街道", "收件人街道2", "收件人城市", "收件人邮编", "收件人国家", "收件人电话", "货号x数量", "订单号", "类型"}
             For i As Integer = 0 To strArray.Length - 1
                 Dim column As DataColumn = New DataColumn()
-                column.DataType = System.Type.GetType("System.String")
+                column.DataType = GetType(String)
                 column.ColumnName = strArray(i)
                 ModuleMain.tbOrderBatchTongtool.Columns.Add(column)
             Next
@@ -58,8 +58,6 @@ Public Class ClassYunApp
         Log("获取订单信息：")
         ' Unlike ttCheckNew, an empty status is sent as an empty value, "status=".
         Dim wStatus As String = status
-
-        Dim Type As String = "1"
 
         Dim CreateTimeStart As String = "2011-11-11 14:49"
         ' createTimeEnd is written like createTimeStart, whatever the machine's culture.
@@ -185,8 +183,6 @@ Public Class ClassYunApp
                                            Optional ByVal trackingNumber As String = Nothing, Optional ByVal failureReason As String = Nothing, _
                                            Optional ByVal logisticsSysId As String = Nothing, Optional ByVal uploadCarrier As String = Nothing) As String
         Debug.Print("回写 [A 已在物流公司系统下单]到YunApp")
-
-        Dim Reason As String = "1"
 
         Dim str = New StringBuilder()
         str.AppendFormat("{0}={1}&", "token", API_token)

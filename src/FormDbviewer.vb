@@ -59,8 +59,7 @@ ORDER BY a.OrderID DESC"
                         Dim cmd As New OleDb.OleDbCommand(colfilter, AdoCon)
                         Try
 
-                            Dim sqlinsert As String = "DELETE FROM [Sheet1$];"
-                            cmd.CommandText = sqlinsert
+                            cmd.CommandText = "DELETE FROM [Sheet1$];"
                             cmd.ExecuteNonQuery()
 
                         Catch ex As Exception

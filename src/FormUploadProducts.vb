@@ -118,8 +118,7 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
                     Try
                         ' An existing Sheet1 is emptied. On a new file this fails, and the catch
                         ' creates the sheet with every column as ntext.
-                        Dim strSqlClr As String = "DELETE FROM [Sheet1$];"
-                        cmd.CommandText = strSqlClr
+                        cmd.CommandText = "DELETE FROM [Sheet1$];"
                         cmd.ExecuteNonQuery()
 
                     Catch ex As Exception
@@ -414,10 +413,10 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
             For c = 0 To DataGridViewEXP.Columns.Count - 1
                 If DataGridViewEXP.Columns(c).Visible = True Then '将标题放入文件
                     lienm = DataGridViewEXP.Columns(c).HeaderText
-                    sw.Write(lienm & "" & Chr(9))
+                    sw.Write(lienm & vbTab)
                 End If
             Next
-            sw.Write(Chr(13) & Chr(10))
+            sw.Write(vbCrLf)
 
             For r = 0 To DataGridViewEXP.Rows.Count - 1 '写入文件内容
 
@@ -433,9 +432,9 @@ ORDER BY Categories.CategoryName2, Categories.CategoryName
                                     ' being read as numbers.
                                     strvalue = "'" & strvalue
                                 End If
-                                sw.Write(strvalue & "" & Chr(9))
+                                sw.Write(strvalue & vbTab)
                             Else
-                                sw.Write(Chr(9))
+                                sw.Write(vbTab)
                             End If
                         End If
                     Catch ex As Exception

@@ -89,8 +89,7 @@ Module ModuleMain
     Public Function getRegDDNS(ByVal ip As String) As String
         Try
             If My.Computer.Network.IsAvailable = False Then Return "F"
-            Dim addr As String = ip
-            Dim wReq As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(addr), System.Net.HttpWebRequest)
+            Dim wReq As System.Net.HttpWebRequest = CType(System.Net.WebRequest.Create(ip), System.Net.HttpWebRequest)
             Using wResp As System.Net.HttpWebResponse = CType(wReq.GetResponse(), System.Net.HttpWebResponse)
                 Dim respStream As System.IO.Stream = wResp.GetResponseStream()
                 Dim respStreamReader As System.IO.StreamReader = New System.IO.StreamReader(respStream, System.Text.Encoding.[Default])
@@ -115,7 +114,6 @@ Module ModuleMain
     Public Function exp_sql_ConnectionString(ByVal DDNS As Boolean, ByVal ip As String, Optional name As String = "") As String
         Try
             Dim s() As String
-            ReDim s(6)
             s = ip.Split(",")
             Dim serverip As String = ip
             Dim databaseName As String = "ds_shop"
@@ -245,9 +243,6 @@ Module ModuleMain
             If ConPublic.State = ConnectionState.Closed Then ConPublic.Open()
             Dim cmd As New SqlCommand
 
-            Dim InvoiceSN As String = ""
-            Dim strSQLselectInvoiceSN As String = ""
-
             cmd.Connection = ConPublic
             cmd.CommandTimeout = 10 * 60
             cmd.CommandText = "SELECT JSON_VALUE('{""EDG"":""399"",""EGG"":""28""}', '$.EDG')"
@@ -292,9 +287,6 @@ Module ModuleMain
             Try
                 If ConPublic.State = ConnectionState.Closed Then ConPublic.Open()
                 Dim cmd As New SqlCommand
-
-                Dim InvoiceSN As String = ""
-                Dim strSQLselectInvoiceSN As String = ""
 
                 cmd.Connection = cnSQL
                 ' CommandTimeout is in seconds: 10 * 60 = 600 s, ten minutes.
@@ -375,8 +367,6 @@ Module ModuleMain
             ' returns 0.
             Dim EmployeeID As Int32 = EmployeID
             Dim Status As Integer = 0
-            Dim Final As Integer = 0
-            Dim ShipViaI As Integer = 0
             Dim ShipVia As Integer = 0 'ShipVia 0网络订单 1采购订单 2 POS单 3 外来订单
             Dim UnitPricePuchase As Double = 0
             Dim UnitPrice As Double = 0
@@ -472,7 +462,6 @@ Module ModuleMain
 
             End Try
 
-            Dim orderPayMode As String = ""
             ' This overrides the earlier ShipCity value. The lock text carries the computer name.
             ShipCity = "锁定中" & computerName
             ' Values bind to columns by position, not by variable name: Final gets ShipName,
@@ -509,7 +498,6 @@ Module ModuleMain
         Try
             If My.Settings.DebugDispSQL Then config_log(dsDebug() & vbCrLf & EmployyeAndStatus)
             If My.Settings.MainNoDateTime Then Return "false"
-            Dim ckSubTotal As String = SubTotal.ToString
             Dim SQLNOW As String = Format(Now, "yyyy-M-d H:mm:ss")
 
             ' Repeats Open until the shared connection reports open. ConPublic must be assigned
